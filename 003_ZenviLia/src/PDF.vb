@@ -1,0 +1,54 @@
+Imports System.IO
+Imports iTextSharp.text.pdf
+
+Public Class PDF
+
+    Public Function InfoPDFErstellen(pdfdaten As Stream, ByRef strText01 As String) As Stream
+        Try
+            Using mypdf = pdfdaten
+                Dim ms As New MemoryStream()
+                Dim pdfReader As New PdfReader(mypdf)
+                Dim pdfstempler As New PdfStamper(pdfReader, ms)
+                pdfstempler.Writer.CloseStream = False
+
+                Dim zählerReader As Integer = 0
+                While zählerReader < pdfReader.NumberOfPages
+                    zählerReader += 1
+
+                    pdfstempler.GetOverContent(zählerReader)
+
+                    Dim PDFWidtht As Single = pdfReader.GetPageSize(zählerReader).Width
+                    Dim PDFHeight As Single = pdfReader.GetPageSize(zählerReader).Height
+                    Dim PDFNeuWidth As Single = PDFWidtht / 3
+                    Dim PDFNeulHeight As Single = PDFHeight / 3
+                    Dim Text As iTextSharp.text.pdf.PdfContentByte
+
+                    Text = pdfstempler.GetOverContent(zählerReader)
+                    Dim baseFont As BaseFont = BaseFont.CreateFont
+
+                    Text.SaveState()
+                    Text.BeginText()
+                    Text.SetFontAndSize(baseFont, 16.0F)
+                    Text.SetTextMatrix(1800, 250)
+
+                    Text.ShowText(strText01 + Date.Now.ToString(" dd.MM.yyyy HH:mm:ss"))
+                    Text.EndText()
+                    Text.RestoreState()
+
+                End While
+
+                pdfstempler.Close()
+                pdfReader.Close()
+                Return ms
+            End Using
+        Catch ex As Exception
+            Return Nothing
+        End Try
+
+    End Function
+
+    Public Sub New()
+
+    End Sub
+
+End Class

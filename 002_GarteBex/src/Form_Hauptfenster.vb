@@ -225,7 +225,7 @@ Partial Public Class Form_Hauptfenster
             ' level on the chain needs at least one ref row, and the chain must end.
             Do While zielebene > 0
 
-                zielebene = database.GetEbeneRefs(zielebene)(0)("ref_ebene_id")
+                zielebene = database.GetEbeneRefs(zielebene).Rows(0)("ref_ebene_id")
 
                 _übergeordneteEbenen.Add(zielebene)
 
@@ -251,8 +251,8 @@ Partial Public Class Form_Hauptfenster
                 ' If either text row or the format JSON is missing, the name keeps its default
                 ' value and the document is still listed.
                 Try ' Zugriff auf die Tabelle über den Column-Namen
-                    Dim _table1 = database.GetTexte("de", dokument.id, "datei")(0)
-                    Dim _table2 = database.GetTexte("gb", dokument.id, "datei")(0)
+                    Dim _table1 = database.GetTexte("de", dokument.id, "datei").Rows(0)
+                    Dim _table2 = database.GetTexte("gb", dokument.id, "datei").Rows(0)
 
                     ' Formatting comes only from the German row; the English row supplies nothing
                     ' but its content.
@@ -307,16 +307,16 @@ Partial Public Class Form_Hauptfenster
                 ' Only the German result is checked; when it exists, the English one is assumed to
                 ' have a row as well.
                 If IsNothing(texttable1_de) = False Then
-                    _selectmitdaten.oneselect.text1.lng_de = texttable1_de(0)("inhalt")
-                    _selectmitdaten.oneselect.text1.lng_gb = texttable1_gb(0)("inhalt")
+                    _selectmitdaten.oneselect.text1.lng_de = texttable1_de.Rows(0)("inhalt")
+                    _selectmitdaten.oneselect.text1.lng_gb = texttable1_gb.Rows(0)("inhalt")
                 End If
 
                 Dim texttable2_de = database.GetTexte("de", _select("selects_id"), "select_field_text2")
                 Dim texttable2_gb = database.GetTexte("gb", _select("selects_id"), "select_field_text2")
 
                 If IsNothing(texttable2_de) = False Then
-                    _selectmitdaten.oneselect.text2.lng_de = texttable2_de(0)("inhalt")
-                    _selectmitdaten.oneselect.text2.lng_gb = texttable2_gb(0)("inhalt")
+                    _selectmitdaten.oneselect.text2.lng_de = texttable2_de.Rows(0)("inhalt")
+                    _selectmitdaten.oneselect.text2.lng_gb = texttable2_gb.Rows(0)("inhalt")
                 End If
 
                 _selectmitdaten.oneselect.options = New Dictionary(Of Long, Daten_oneselect_options)
@@ -333,8 +333,8 @@ Partial Public Class Form_Hauptfenster
                         Dim _selectoptiontable_de = database.GetTexte("de", _selectoption("selects_content_id"), "select_text")
                         Dim _selectoptiontable_gb = database.GetTexte("gb", _selectoption("selects_content_id"), "select_text")
 
-                        _selectoptionsdate.text.lng_de = _selectoptiontable_de(0)("inhalt")
-                        _selectoptionsdate.text.lng_gb = _selectoptiontable_gb(0)("inhalt")
+                        _selectoptionsdate.text.lng_de = _selectoptiontable_de.Rows(0)("inhalt")
+                        _selectoptionsdate.text.lng_gb = _selectoptiontable_gb.Rows(0)("inhalt")
 
                         _selectoptionsdate.dateien = New List(Of Long)
 
@@ -546,7 +546,7 @@ Partial Public Class Form_Hauptfenster
     ''' </summary>
     Private Function getDatei(datei_id As Long) As ZenviLia.Strukturen.Daten_dokumente
 
-        Dim _dateirow As DataRow = database.GetDokument(datei_id)(0)
+        Dim _dateirow As DataRow = database.GetDokument(datei_id).Rows(0)
         Dim _dateiinhalt As ZenviLia.Strukturen.Daten_dokumente
 
 
@@ -556,8 +556,8 @@ Partial Public Class Form_Hauptfenster
         _dateiinhalt.size = _dateirow("size")
 
         Try ' Zugriff auf die Tabelle über den Column-Namen
-            Dim _table1 = database.GetTexte("de", _dateiinhalt.id, "datei")(0)
-            Dim _table2 = database.GetTexte("gb", _dateiinhalt.id, "datei")(0)
+            Dim _table1 = database.GetTexte("de", _dateiinhalt.id, "datei").Rows(0)
+            Dim _table2 = database.GetTexte("gb", _dateiinhalt.id, "datei").Rows(0)
 
             _dateiinhalt.name = Json.JsonConvert.DeserializeObject(Of Daten_textformat)(_table1("format").ToString)
 
@@ -581,7 +581,7 @@ Partial Public Class Form_Hauptfenster
 
 
         ' Lizensnehmer
-        Dim kundenname = database.GetKundenByLicense(Api.GetSchlüssel())(0)
+        Dim kundenname = database.GetKundenByLicense(Api.GetSchlüssel()).Rows(0)
 
 
         'Stempel hinzufügen

@@ -414,7 +414,7 @@ Partial Public Class Class_sqli
 
             ' Each ALTER runs in its own Try, so one failing statement does not stop the others.
             ' The method can therefore be called repeatedly.
-            For Each sql In tables
+            For Each sql As String In tables
                 Try
                     ExecuteNonQuery(sql, Nothing)
                 Catch ex As Exception

@@ -7,8 +7,6 @@ Imports System.Web
 #End If
 Partial Public Class Class_sqli
 
-    Private connection As SQLiteConnection
-
     ''' <summary>
     ''' Fügt mehrere Ebene-Datensätze in einem Batch ein
     ''' </summary>

@@ -485,7 +485,7 @@ WHERE
             Dim query As String = "SELECT * FROM icon WHERE icon_id = '" & icon_id & "'"
             Dim dt As DataTable = ExecuteQuery(query)
             If dt.Rows.Count > 0 Then
-                Return dt(0)
+                Return dt.Rows(0)
             Else
                 Return Nothing
             End If

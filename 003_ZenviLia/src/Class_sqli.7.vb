@@ -62,18 +62,18 @@ Partial Public Class Class_sqli
         ' For ids of zero or less, no level row is read; only the id, central texts, child
         ' links and rights are filled in.
         If ebene_id > 0 Then
-            Dim eb As DataRow = GetEbene(ebene_id)(0)
+            Dim eb As DataRow = GetEbene(ebene_id).Rows(0)
             If Not IsNothing(eb) Then
                 Dim id As Object = eb("ebene_id")
                 ' The id is taken from the stored row rather than from the argument.
                 self_return.id = Convert.ToInt64(id)
 
-                Dim txt_lng_de As DataRow = GetTexte("de", self_return.id, "ebene_name")(0)
-                Dim txt_lng_gb As DataRow = GetTexte("gb", self_return.id, "ebene_name")(0)
-                Dim txt_lng_de_text1 As DataRow = GetTexte("de", self_return.id, "ebene_text1")(0)
-                Dim txt_lng_de_text1_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text1")(0)
-                Dim txt_lng_de_text2 As DataRow = GetTexte("de", self_return.id, "ebene_text2")(0)
-                Dim txt_lng_de_text2_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text2")(0)
+                Dim txt_lng_de As DataRow = GetTexte("de", self_return.id, "ebene_name").Rows(0)
+                Dim txt_lng_gb As DataRow = GetTexte("gb", self_return.id, "ebene_name").Rows(0)
+                Dim txt_lng_de_text1 As DataRow = GetTexte("de", self_return.id, "ebene_text1").Rows(0)
+                Dim txt_lng_de_text1_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text1").Rows(0)
+                Dim txt_lng_de_text2 As DataRow = GetTexte("de", self_return.id, "ebene_text2").Rows(0)
+                Dim txt_lng_de_text2_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text2").Rows(0)
 
                 self_return.name = New Strukturen.Daten_text With {.lng_de = txt_lng_de("inhalt"), .lng_gb = txt_lng_gb("inhalt")}
 
@@ -125,7 +125,7 @@ Partial Public Class Class_sqli
                 ' German and English rows are paired by position, so both queries must return
                 ' their rows in the same order, and the English table needs at least as many
                 ' rows as the German one.
-                zentraltxt_row.text = New Strukturen.Daten_text With {.lng_de = txt("inhalt").ToString, .lng_gb = zentraltxt_gb(i)("inhalt").ToString}
+                zentraltxt_row.text = New Strukturen.Daten_text With {.lng_de = txt("inhalt").ToString, .lng_gb = zentraltxt_gb.Rows(i)("inhalt").ToString}
                 i = i + 1
                 self_return.ebenentexte.Add(zentraltxt_row)
             Next
@@ -144,9 +144,9 @@ Partial Public Class Class_sqli
         Dim get_berechtigung As DataTable = GetBerechtigungen(self_return.id)
         If Not IsNothing(get_berechtigung) Then
             ' Only the first permission row is used, even if the level has several.
-            rechte.berechtigung_id = get_berechtigung(0)("berechtigung_id")
-            rechte.BerechtigungErforderlich = get_berechtigung(0)("BerechtigungErforderlich").ToString
-            rechte.BerechtigungTechnikerErforderlich = get_berechtigung(0)("BerechtigungTechnikerErforderlich").ToString
+            rechte.berechtigung_id = get_berechtigung.Rows(0)("berechtigung_id")
+            rechte.BerechtigungErforderlich = get_berechtigung.Rows(0)("BerechtigungErforderlich").ToString
+            rechte.BerechtigungTechnikerErforderlich = get_berechtigung.Rows(0)("BerechtigungTechnikerErforderlich").ToString
         End If
 
         ' This runs even when no permission row was found, and then queries with whatever
@@ -172,17 +172,17 @@ Partial Public Class Class_sqli
         self_return.id = ebene_id
 
         If ebene_id > 0 Then
-            Dim eb As DataRow = GetEbene(ebene_id)(0)
+            Dim eb As DataRow = GetEbene(ebene_id).Rows(0)
             If Not IsNothing(eb) Then
                 Dim id As Object = eb("ebene_id")
                 self_return.id = Convert.ToInt64(id)
 
-                Dim txt_lng_de As DataRow = GetTexte("de", self_return.id, "ebene_name")(0)
-                Dim txt_lng_gb As DataRow = GetTexte("gb", self_return.id, "ebene_name")(0)
-                Dim txt_lng_de_text1 As DataRow = GetTexte("de", self_return.id, "ebene_text1")(0)
-                Dim txt_lng_de_text1_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text1")(0)
-                Dim txt_lng_de_text2 As DataRow = GetTexte("de", self_return.id, "ebene_text2")(0)
-                Dim txt_lng_de_text2_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text2")(0)
+                Dim txt_lng_de As DataRow = GetTexte("de", self_return.id, "ebene_name").Rows(0)
+                Dim txt_lng_gb As DataRow = GetTexte("gb", self_return.id, "ebene_name").Rows(0)
+                Dim txt_lng_de_text1 As DataRow = GetTexte("de", self_return.id, "ebene_text1").Rows(0)
+                Dim txt_lng_de_text1_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text1").Rows(0)
+                Dim txt_lng_de_text2 As DataRow = GetTexte("de", self_return.id, "ebene_text2").Rows(0)
+                Dim txt_lng_de_text2_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text2").Rows(0)
 
                 self_return.name = New Strukturen.Daten_text With {.lng_de = txt_lng_de("inhalt"), .lng_gb = txt_lng_gb("inhalt")}
 

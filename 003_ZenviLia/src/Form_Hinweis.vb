@@ -48,7 +48,7 @@ Public Class Form_Hinweis
         ' bestaetigungoffen is already False here, so both branches close without raising
         ' UC_hinweis_cancled, even when sending fails. Row 0, column 0 must hold a value
         ' convertible to Long.
-        If Api.update.SendHinweis(CLng(hinweisdaten(0)(0))) = True Then
+        If Api.update.SendHinweis(CLng(hinweisdaten.Rows(0)(0))) = True Then
             MsgBox(LanguageManager.Instance.GetText("Form_Hinweis.Message.Success", "Erfolgreich gespeichert" & vbNewLine & vbNewLine & "Successfully saved"))
             Me.Close()
         Else
@@ -82,9 +82,9 @@ Public Class Form_Hinweis
             Try
                 ' Column 2 holds the German text and column 3 the English one. If decoding or
                 ' loading the RTF throws, the raw cell is shown as plain text.
-                RichTextBox1.Rtf = Class_base64.FromBase64(hinweisdaten(0)(2))
+                RichTextBox1.Rtf = Class_base64.FromBase64(hinweisdaten.Rows(0)(2))
             Catch ex As Exception
-                RichTextBox1.Text = hinweisdaten(0)(2)
+                RichTextBox1.Text = hinweisdaten.Rows(0)(2)
             End Try
         ElseIf sprache = "gb" Then
             '##########################################################
@@ -95,9 +95,9 @@ Public Class Form_Hinweis
             CheckBox1.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox1.Text.EN", "I have read the '{0}' and agree with them.").Replace("{0}", Me.Text)
             CheckBox2.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox2.Text.EN", "By clicking on '{0}', the form will be saved and transmitted to Dravivex AG." & vbNewLine & "I agree with the transmission.").Replace("{0}", Button1.Text)
             Try
-                RichTextBox1.Rtf = Class_base64.FromBase64(hinweisdaten(0)(3))
+                RichTextBox1.Rtf = Class_base64.FromBase64(hinweisdaten.Rows(0)(3))
             Catch ex As Exception
-                RichTextBox1.Text = hinweisdaten(0)(3)
+                RichTextBox1.Text = hinweisdaten.Rows(0)(3)
             End Try
         End If
     End Sub

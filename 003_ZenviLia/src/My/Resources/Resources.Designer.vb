@@ -147,7 +147,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to 2.5.4.
+        '''  Looks up a localized string similar to 254.
         '''</summary>
         Friend ReadOnly Property version() As String
             Get

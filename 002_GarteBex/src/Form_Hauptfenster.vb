@@ -28,7 +28,7 @@ Partial Public Class Form_Hauptfenster
     Dim ebene As ZenviLia.Strukturen.Daten_einzelebene
     Friend zurückspeicher As New List(Of Integer)
     Friend zurückspeicher_titel As New List(Of Integer)
-    Dim timer_update As New Timer
+    Dim WithEvents timer_update As New Timer
     Public database As Class_sqli
     Dim updatevorhanden As Boolean = False
 #End Region
@@ -77,7 +77,7 @@ Partial Public Class Form_Hauptfenster
         Me.Close()
     End Sub
 
-    Private Sub updatetimer()
+    Private Sub updatetimer() Handles timer_update.Tick
         ' Polling stops as soon as a result comes back; while programmupdate returns Nothing, the
         ' timer keeps running.
         Dim pUpdate = Api.programmupdate()
@@ -708,6 +708,8 @@ Partial Public Class Form_Hauptfenster
 
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As DoWorkEventArgs) Handles BackgroundWorker_cacheupdate.DoWork
+        ' A server stand newer than the cache's latest change means the cache is out of date.
+        updatevorhanden = Api.update.GetCacheTime() > database.getLatestChanges()
 
     End Sub
 

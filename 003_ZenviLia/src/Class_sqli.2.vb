@@ -8,7 +8,7 @@ Partial Public Class Class_sqli
     ''' keeping the old value, so callers must pass the full row.
     ''' </summary>
     Public Function UpdateChangelog(changelog_id As Long, licens_id As Long?, json As String, lastchange As DateTime) As Boolean
-        Dim sql As String = "UPDATE changelog SET licens_id = @licens_id, json = @json, lastchange = @lastchange WHERE changelog_id = @changelog_id"
+        Dim sql As String = "UPDATE changelog SET licens_id = @licens_id, json = @json, lastchange_changelog = @lastchange WHERE changelog_id = @changelog_id"
         Dim param As New Dictionary(Of String, Object) From {
             {"@changelog_id", changelog_id},
             {"@licens_id", If(licens_id.HasValue, CType(licens_id.Value, Object), DBNull.Value)},
@@ -55,7 +55,7 @@ Partial Public Class Class_sqli
         Return CLng(Me.ExecuteScalar("SELECT last_insert_rowid()", Nothing))
     End Function
     Public Function UpdateHinweis(hinweis_id As Long, gueltig_ab As DateTime?, text_de As String, text_gb As String, lastchange As DateTime) As Boolean
-        Dim sql As String = "UPDATE hinweis SET gueltig_ab = @gueltig_ab, text_de = @text_de, text_gb = @text_gb, lastchange = @lastchange WHERE hinweis_id = @hinweis_id"
+        Dim sql As String = "UPDATE hinweis SET gueltig_ab = @gueltig_ab, text_de = @text_de, text_gb = @text_gb, lastchange_hinweis = @lastchange WHERE hinweis_id = @hinweis_id"
         Dim param As New Dictionary(Of String, Object) From {
             {"@hinweis_id", hinweis_id},
             {"@gueltig_ab", If(gueltig_ab.HasValue, CType(gueltig_ab.Value, Object), DBNull.Value)},
@@ -66,7 +66,7 @@ Partial Public Class Class_sqli
         Return Me.ExecuteNonQuery(sql, param) > 0
     End Function
     Public Function InsertHinweisOk(hinweis_id As Long, license_id As Long, datetime As DateTime?, lastchange As DateTime) As Long
-        Dim sql As String = "INSERT INTO hinweis_ok (hinweis_id, license_id, datetime, lastchange) VALUES (@hinweis_id, @license_id, @datetime, @lastchange)"
+        Dim sql As String = "INSERT INTO hinweis_ok (hinweis_id, license_id, datetime, lastchange_hinweis_ok) VALUES (@hinweis_id, @license_id, @datetime, @lastchange)"
         Dim param As New Dictionary(Of String, Object) From {
             {"@hinweis_id", hinweis_id},
             {"@license_id", license_id},
@@ -77,7 +77,7 @@ Partial Public Class Class_sqli
         Return CLng(Me.ExecuteScalar("SELECT last_insert_rowid()", Nothing))
     End Function
     Public Function UpdateHinweisOk(hinweis_ok_id As Long, hinweis_id As Long, license_id As Long, datetime As DateTime?, lastchange As DateTime) As Boolean
-        Dim sql As String = "UPDATE hinweis_ok SET hinweis_id = @hinweis_id, license_id = @license_id, datetime = @datetime, lastchange = @lastchange WHERE hinweis_ok_id = @hinweis_ok_id"
+        Dim sql As String = "UPDATE hinweis_ok SET hinweis_id = @hinweis_id, license_id = @license_id, datetime = @datetime, lastchange_hinweis_ok = @lastchange WHERE hinweis_ok_id = @hinweis_ok_id"
         Dim param As New Dictionary(Of String, Object) From {
             {"@hinweis_ok_id", hinweis_ok_id},
             {"@hinweis_id", hinweis_id},
@@ -88,7 +88,7 @@ Partial Public Class Class_sqli
         Return Me.ExecuteNonQuery(sql, param) > 0
     End Function
     Public Function InsertIcon(dateiname As String, dateiart As String, size As Integer?, dateivorhanden As DateTime?, lastchange As DateTime) As Long
-        Dim sql As String = "INSERT INTO icon (dateiname, dateiart, size, dateivorhanden, lastchange) VALUES (@dateiname, @dateiart, @size, @dateivorhanden, @lastchange)"
+        Dim sql As String = "INSERT INTO icon (dateiname, dateiart, size, dateivorhanden, lastchange_icon) VALUES (@dateiname, @dateiart, @size, @dateivorhanden, @lastchange)"
         Dim param As New Dictionary(Of String, Object) From {
             {"@dateiname", If(dateiname, DBNull.Value)},
             {"@dateiart", If(dateiart, DBNull.Value)},
@@ -134,7 +134,7 @@ Partial Public Class Class_sqli
     ''' no current time is filled in.
     ''' </summary>
     Public Function InsertLicens(kunde_id As Integer?, serialnumber As String, admin As String, techniker As String, ausgabename As String, email As String, date_lastseen As DateTime?, lastchange As DateTime) As Long
-        Dim sql As String = "INSERT INTO licens (kunde_id, serialnumber, admin, techniker, ausgabename, email, date_lastseen, lastchange) VALUES (@kunde_id, @serialnumber, @admin, @techniker, @ausgabename, @email, @date_lastseen, @lastchange)"
+        Dim sql As String = "INSERT INTO licens (kunde_id, serialnumber, admin, techniker, ausgabename, email, date_lastseen, lastchange_licens) VALUES (@kunde_id, @serialnumber, @admin, @techniker, @ausgabename, @email, @date_lastseen, @lastchange)"
         Dim param As New Dictionary(Of String, Object) From {
             {"@kunde_id", If(kunde_id.HasValue, CType(kunde_id.Value, Object), DBNull.Value)},
             {"@serialnumber", If(serialnumber, DBNull.Value)},
@@ -172,7 +172,7 @@ Partial Public Class Class_sqli
     ''' values are bound as given, with no range check here.
     ''' </summary>
     Public Function InsertSelect(x As Integer?, y As Integer?, alpha As Integer?, r As Integer?, g As Integer?, b As Integer?, icon_id As Integer?, ebene_alpha As Integer?, ebene_r As Integer?, ebene_g As Integer?, ebene_b As Integer?, internebezeichnung As String, lastchange As DateTime) As Long
-        Dim sql As String = "INSERT INTO selects (x, y, alpha, r, g, b, icon_id, ebene_alpha, ebene_r, ebene_g, ebene_b, internebezeichnung, lastchange) VALUES (@x, @y, @alpha, @r, @g, @b, @icon_id, @ebene_alpha, @ebene_r, @ebene_g, @ebene_b, @internebezeichnung, @lastchange)"
+        Dim sql As String = "INSERT INTO selects (x, y, alpha, r, g, b, icon_id, ebene_alpha, ebene_r, ebene_g, ebene_b, internebezeichnung, lastchange_selects) VALUES (@x, @y, @alpha, @r, @g, @b, @icon_id, @ebene_alpha, @ebene_r, @ebene_g, @ebene_b, @internebezeichnung, @lastchange)"
         Dim param As New Dictionary(Of String, Object) From {
             {"@x", If(x.HasValue, CType(x.Value, Object), DBNull.Value)},
             {"@y", If(y.HasValue, CType(y.Value, Object), DBNull.Value)},
@@ -192,11 +192,10 @@ Partial Public Class Class_sqli
         Return CLng(Me.ExecuteScalar("SELECT last_insert_rowid()", Nothing))
     End Function
     ''' <summary>
-    ''' Unlike the other updates, this writes lastchange_ebene, and it overwrites all thirteen
-    ''' columns on each call.
+    ''' It overwrites all thirteen columns on each call.
     ''' </summary>
     Public Function UpdateSelect(selects_id As Long, x As Integer?, y As Integer?, alpha As Integer?, r As Integer?, g As Integer?, b As Integer?, icon_id As Integer?, ebene_alpha As Integer?, ebene_r As Integer?, ebene_g As Integer?, ebene_b As Integer?, internebezeichnung As String, lastchange As DateTime) As Boolean
-        Dim sql As String = "UPDATE selects SET x = @x, y = @y, alpha = @alpha, r = @r, g = @g, b = @b, icon_id = @icon_id, ebene_alpha = @ebene_alpha, ebene_r = @ebene_r, ebene_g = @ebene_g, ebene_b = @ebene_b, internebezeichnung = @internebezeichnung, lastchange_ebene = @lastchange WHERE selects_id = @selects_id"
+        Dim sql As String = "UPDATE selects SET x = @x, y = @y, alpha = @alpha, r = @r, g = @g, b = @b, icon_id = @icon_id, ebene_alpha = @ebene_alpha, ebene_r = @ebene_r, ebene_g = @ebene_g, ebene_b = @ebene_b, internebezeichnung = @internebezeichnung, lastchange_selects = @lastchange WHERE selects_id = @selects_id"
         Dim param As New Dictionary(Of String, Object) From {
             {"@selects_id", selects_id}
         }
@@ -221,7 +220,7 @@ Partial Public Class Class_sqli
     ''' selects_id may be Nothing, which leaves the entry stored without a parent layer (NULL).
     ''' </summary>
     Public Function InsertSelectsContent(selects_id As Long?, name As String, lastchange As DateTime) As Long
-        Dim sql As String = "INSERT INTO selects_content (selects_id, name, lastchange) VALUES (@selects_id, @name, @lastchange)"
+        Dim sql As String = "INSERT INTO selects_content (selects_id, name, lastchange_selects_content) VALUES (@selects_id, @name, @lastchange)"
         Dim param As New Dictionary(Of String, Object) From {
             {"@selects_id", If(selects_id.HasValue, CType(selects_id.Value, Object), DBNull.Value)},
             {"@name", If(name, DBNull.Value)},
@@ -232,7 +231,7 @@ Partial Public Class Class_sqli
     End Function
 
     Public Function UpdateSelectsContent(selects_content_id As Long, selects_id As Long?, name As String, lastchange As DateTime) As Boolean
-        Dim sql As String = "UPDATE selects_content SET selects_id = @selects_id, name = @name, lastchange = @lastchange WHERE selects_content_id = @selects_content_id"
+        Dim sql As String = "UPDATE selects_content SET selects_id = @selects_id, name = @name, lastchange_selects_content = @lastchange WHERE selects_content_id = @selects_content_id"
         Dim param As New Dictionary(Of String, Object) From {
             {"@selects_content_id", selects_content_id},
             {"@selects_id", If(selects_id.HasValue, CType(selects_id.Value, Object), DBNull.Value)},
@@ -246,7 +245,7 @@ Partial Public Class Class_sqli
     ''' ref_id becomes NULL when absent. Strings map Nothing to NULL but keep empty strings.
     ''' </summary>
     Public Function UpdateText(text_id As Long, inhalt As String, format As String, art As String, sprache As String, ref_id As Long?, lastchange As DateTime) As Boolean
-        Dim sql As String = "UPDATE text SET inhalt = @inhalt, format = @format, art = @art, sprache = @sprache, ref_id = @ref_id, lastchange = @lastchange WHERE text_id = @text_id"
+        Dim sql As String = "UPDATE text SET inhalt = @inhalt, format = @format, art = @art, sprache = @sprache, ref_id = @ref_id, lastchange_text = @lastchange WHERE text_id = @text_id"
         Dim param As New Dictionary(Of String, Object) From {
             {"@text_id", text_id},
             {"@inhalt", If(inhalt, DBNull.Value)},

@@ -353,6 +353,9 @@ Partial Public Class Class_sqli
             If IsHinweisAlreadyConfirmed(hinweisId, Convert.ToInt64(licenseId)) Then
                 Return True ' Already confirmed
             End If
+
+            InsertHinweisOk(hinweisId, Convert.ToInt64(licenseId), Nothing, DateTime.Now)
+            Return True
         Catch ex As Exception
             Return False
         End Try

@@ -24,7 +24,7 @@ Partial Public Class Class_sqli
                     ' INSERT OR REPLACE deletes a row with a conflicting key and inserts a new
                     ' one, so any column not listed here gets its default rather than keeping its
                     ' old value. The change stamp comes from SQLite in UTC, not from the record.
-                    Dim query As String = "INSERT OR REPLACE INTO ebene (ebene_id, internebezeichnung, icon_id, x, y, alpha, r, g, b, lastchange_ebene) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, datetime('now'))"
+                    Dim query As String = "INSERT OR REPLACE INTO ebene (ebene_id, internebezeichnung, icon_id, x, y, alpha, r, g, b, ebene_alpha, ebene_r, ebene_g, ebene_b, lastchange_ebene) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, datetime('now'))"
                     Using command As New SQLiteCommand(query, connection, trans)
                         command.Parameters.Add("@ebene_id", DbType.Int32)
                         command.Parameters.Add("@internebezeichnung", DbType.String)
@@ -35,6 +35,10 @@ Partial Public Class Class_sqli
                         command.Parameters.Add("@r", DbType.Int32)
                         command.Parameters.Add("@g", DbType.Int32)
                         command.Parameters.Add("@b", DbType.Int32)
+                        command.Parameters.Add("@ebene_alpha", DbType.Int32)
+                        command.Parameters.Add("@ebene_r", DbType.Int32)
+                        command.Parameters.Add("@ebene_g", DbType.Int32)
+                        command.Parameters.Add("@ebene_b", DbType.Int32)
                         ' Prepared once and reused for every record; only the parameter values
                         ' change on each pass.
                         command.Prepare()
@@ -53,6 +57,10 @@ Partial Public Class Class_sqli
                             command.Parameters("@r").Value = If(record.r, DBNull.Value)
                             command.Parameters("@g").Value = If(record.g, DBNull.Value)
                             command.Parameters("@b").Value = If(record.b, DBNull.Value)
+                            command.Parameters("@ebene_alpha").Value = If(record.ebene_alpha, DBNull.Value)
+                            command.Parameters("@ebene_r").Value = If(record.ebene_r, DBNull.Value)
+                            command.Parameters("@ebene_g").Value = If(record.ebene_g, DBNull.Value)
+                            command.Parameters("@ebene_b").Value = If(record.ebene_b, DBNull.Value)
                             command.ExecuteNonQuery()
                         Next
                     End Using

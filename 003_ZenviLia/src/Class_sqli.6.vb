@@ -450,9 +450,9 @@ WHERE
     End Function
     Public Function GetSZentraltexteByEbene(ebene_id As Long) As DataTable
         Try
-            Dim query As String = "SELECT zentraltext ref_ebene_id =  '" & ebene_id & "'"
+            Dim query As String = "SELECT zentraltext.* FROM zentraltext INNER JOIN zuordnung_zentraltext ON zentraltext.zentraltext_id = zuordnung_zentraltext.zentraltext_id WHERE zuordnung_zentraltext.ebene_id = @ebene_id"
 
-            Dim dt As DataTable = ExecuteQuery(query)
+            Dim dt As DataTable = ExecuteQuery(query, New Dictionary(Of String, Object) From {{"@ebene_id", ebene_id}})
             If dt.Rows.Count > 0 Then
                 Return dt
             Else
@@ -596,7 +596,7 @@ WHERE
 
     Public Function GetZentraltexte() As DataTable
         Try
-            Dim query As String = "SELECT * FROM zentraltexte"
+            Dim query As String = "SELECT * FROM zentraltext"
             Dim dt As DataTable = ExecuteQuery(query)
             If dt.Rows.Count > 0 Then
                 Return dt
@@ -609,7 +609,7 @@ WHERE
     End Function
     Public Function GetZentraltext(zentraltext_id) As DataTable
         Try
-            Dim query As Object = "SELECT * FROM zentraltexte WHERE zentraltext_id = @zentraltext_id"
+            Dim query As Object = "SELECT * FROM zentraltext WHERE zentraltext_id = @zentraltext_id"
             Dim dt As DataTable = ExecuteQuery(query, New Dictionary(Of String, Object) From {{"@zentraltext_id", zentraltext_id}})
             If dt.Rows.Count > 0 Then
                 Return dt

@@ -40,3 +40,49 @@ Friend Module Hilfen
         Return Abwarten(api.update.SendSQLdirect(New Update.sqldirect With {.sql = sql.ToList()}))
     End Function
 End Module
+
+''' <summary>
+''' The main window as the licence form opens it (Weiter), loaded and synced for the second key
+''' of the seed, whose notice is confirmed on the server first so that Load does not stop at it.
+''' </summary>
+Friend Module Fenster
+    Public Const Zweitschluessel As String = "4711002"
+
+    Function OffenesHauptfenster(Optional key As String = Zweitschluessel) As Form_Hauptfenster
+        If Directory.Exists(Ordner(key)) Then Directory.Delete(Ordner(key), True)
+        Dim ablage As New Class_sqli(Path.GetTempFileName())
+        ablage.setActualKey(key)
+        Assert.True(New Update(ablage).SendHinweis(1))
+        ablage.CloseConnection()
+
+        Dim fl As New Form_lizenzpruefung()
+        fl.ListBox_Lizenzen.Items.Add(key)
+        fl.ListBox_Lizenzen.SelectedIndex = 0
+        GetType(Form_lizenzpruefung).GetMethod("Weiter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(fl, Nothing)
+        Dim hf = fl.Hauptfenster
+        Assert.True(Dialoge.Warten(Function() hf.Timer_cacheupdate.Enabled, 120))
+        hf.Timer_cacheupdate.Stop()
+        Return hf
+    End Function
+
+    Sub Schliessen(hf As Form_Hauptfenster)
+        hf.database.CloseConnection()
+        hf.FL.Dispose()
+        hf.Dispose()
+    End Sub
+
+    ''' <summary>Raises a control's Click as a mouse click on it would.</summary>
+    Sub Klicken(control As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>A private field; a WithEvents one lies behind its name with a leading _.</summary>
+    Function Feld(Of T)(ziel As Object, name As String) As T
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Return CType(If(ziel.GetType().GetField(name, flags), ziel.GetType().GetField("_" & name, flags)).GetValue(ziel), T)
+    End Function
+
+    Function Steuerelemente(Of T As Control)(panel As Control) As List(Of T)
+        Return panel.Controls.OfType(Of T)().ToList()
+    End Function
+End Module

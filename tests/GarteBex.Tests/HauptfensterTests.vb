@@ -1,0 +1,43 @@
+Public Class HauptfensterTests
+
+    ' G11: the update timer's Tick runs the update check; an answer stops the polling.
+    <Fact>
+    Public Sub UpdateTimer_FragtNachDemUpdateUndHoertBeiAntwortAuf()
+        Using dialoge As New Dialoge()
+            Dim hf = OffenesHauptfenster()
+            Dim timer = Feld(Of Timer)(hf, "timer_update")
+            Assert.False(timer.Enabled)
+            ' As Load starts it when no answer came, only sooner.
+            timer.Interval = 50
+            timer.Start()
+            Assert.True(Dialoge.Warten(Function() Not timer.Enabled, 20))
+            Schliessen(hf)
+        End Using
+    End Sub
+
+    ' G10: the background check compares the server's stand with the cache's latest change.
+    <Fact>
+    Public Sub CacheCheck_MeldetNeuerenServerstandUndNachDemSyncKeinen()
+        Using dialoge As New Dialoge()
+            If Directory.Exists(Ordner(Zweitschluessel)) Then Directory.Delete(Ordner(Zweitschluessel), True)
+            Dim hf As New Form_Hauptfenster(Zweitschluessel)
+            hf.database.setActualKey(Zweitschluessel)
+            hf.Api = New API("https://license-server.example", Zweitschluessel, hf.database)
+            Dim tick = Sub() GetType(Form_Hauptfenster).GetMethod("Timer_cacheupdate_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                                 .Invoke(hf, {hf, EventArgs.Empty})
+
+            tick()
+            Assert.True(Dialoge.Warten(Function() Not hf.BackgroundWorker_cacheupdate.IsBusy AndAlso Feld(Of Boolean)(hf, "updatevorhanden")))
+            tick()
+            Assert.Equal(Color.LightSalmon, hf.PictureBox_Aktuallisieren.BackColor)
+
+            Abwarten(hf.database.datenupdate(Nothing, Nothing))
+            tick()
+            Assert.True(Dialoge.Warten(Function() Not hf.BackgroundWorker_cacheupdate.IsBusy AndAlso Not Feld(Of Boolean)(hf, "updatevorhanden")))
+            tick()
+            Assert.NotEqual(Color.LightSalmon, hf.PictureBox_Aktuallisieren.BackColor)
+            hf.database.CloseConnection()
+            hf.Dispose()
+        End Using
+    End Sub
+End Class

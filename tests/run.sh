@@ -17,6 +17,8 @@ home=$(mktemp -d)
 vb=tests/GarteBex.Tests/bin/Debug/net48/GarteBex.Tests.exe
 set +e
 HOME="$home" mono "$vb" | tee "$home/out.txt"; rc=${PIPESTATUS[0]}
-awk '/Total: /{gsub(",","");for(i=1;i<=NF;i++){if($i=="Total:")t=$(i+1);if($i=="Errors:")e=$(i+1);if($i=="Failed:")f=$(i+1)}}
+# The deep-link tests need the program started with a link (see tests/GarteBex.Tests/Programm.vb).
+HOME="$home" mono "$vb" ebene ev6://3/ | tee -a "$home/out.txt"; [ "${PIPESTATUS[0]}" = 0 ] || rc=1
+awk '/ Total: /{gsub(",","");for(i=1;i<=NF;i++){if($i=="Total:")t+=$(i+1);if($i=="Errors:")e+=$(i+1);if($i=="Failed:")f+=$(i+1)}}
      END{printf "%d passed, %d failed\n", t-e-f, f+e}' "$home/out.txt"
 exit $rc

@@ -76,3 +76,25 @@ Public Class ApiTests
         End Using
     End Sub
 End Class
+
+Public Class CacheSchluesselTests
+
+    ' G13: a cached file that does not decrypt with the key is cleared and fetched again.
+    <Fact>
+    Public Sub FremdVerschluesselteDatei_WirdGeloeschtUndNeuGeladen()
+        Using dialoge As New Dialoge(DialogResult.Yes)
+            Dim db = NeuerCache()
+            Dim datei = Path.Combine(Ordner(Schluessel), "dokument_1_handbuch.pdf")
+            Dim alt = Path.Combine(Ordner(Schluessel), "icon_7_alt.png")
+            File.WriteAllText(datei, New Crypt("anderer Schluessel").Verschlüsseln(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("%PDF alt"))))
+            File.WriteAllText(alt, "alt")
+            Dim api As New API("", Schluessel, db)
+            Dim dokument = api.GetDokument(New Strukturen.Daten_dokumente With {.id = 1, .dateiname = "handbuch.pdf"})
+            Assert.Single(dialoge.Geschlossen)
+            Assert.Equal(852, dokument.Length)
+            Assert.False(File.Exists(alt))
+            Assert.StartsWith("JVBERi0", New Crypt(Schluessel).Entschlüsseln(File.ReadAllText(datei)))
+            db.CloseConnection()
+        End Using
+    End Sub
+End Class

@@ -8,7 +8,10 @@ Friend Class Dialoge
 
     Private ReadOnly timer As New Timer With {.Interval = 150}
     Public Property Antwort As DialogResult
+    ''' <summary>A dialog for which this returns True is left to it instead of being closed.</summary>
+    Public Property Eigene As Func(Of Form, Boolean) = Function(f) False
     Public ReadOnly Geschlossen As New List(Of String)
+    Private ReadOnly behandelt As New HashSet(Of Form)
 
     Public Sub New(Optional antwort As DialogResult = DialogResult.OK)
         ' Awaits in the code under test continue on this thread, as in the program.
@@ -20,9 +23,11 @@ Friend Class Dialoge
 
     Private Sub Schliessen(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If f.Modal Then
+            If f.Modal AndAlso Not behandelt.Contains(f) AndAlso Not Eigene(f) Then
+                behandelt.Add(f)
                 Geschlossen.Add(f.Text)
-                f.DialogResult = Antwort
+                ' After this tick, so that a dialog that opens while this one closes is answered too.
+                f.BeginInvoke(Sub() f.DialogResult = Antwort)
             End If
         Next
     End Sub

@@ -42,18 +42,21 @@ Friend Module Hilfen
 End Module
 
 ''' <summary>
-''' The main window as the licence form opens it (Weiter), loaded and synced for the second key
-''' of the seed, whose notice is confirmed on the server first so that Load does not stop at it.
+''' The main window as the licence form opens it (Weiter), loaded and synced, by default for the
+''' second key of the seed, whose notice is confirmed on the server first so that Load does not
+''' stop at it.
 ''' </summary>
 Friend Module Fenster
     Public Const Zweitschluessel As String = "4711002"
 
-    Function OffenesHauptfenster(Optional key As String = Zweitschluessel) As Form_Hauptfenster
+    Function OffenesHauptfenster(Optional key As String = Zweitschluessel, Optional bestaetigen As Boolean = True) As Form_Hauptfenster
         If Directory.Exists(Ordner(key)) Then Directory.Delete(Ordner(key), True)
-        Dim ablage As New Class_sqli(Path.GetTempFileName())
-        ablage.setActualKey(key)
-        Assert.True(New Update(ablage).SendHinweis(1))
-        ablage.CloseConnection()
+        If bestaetigen Then
+            Dim ablage As New Class_sqli(Path.GetTempFileName())
+            ablage.setActualKey(key)
+            Assert.True(New Update(ablage).SendHinweis(1))
+            ablage.CloseConnection()
+        End If
 
         Dim fl As New Form_lizenzpruefung()
         fl.ListBox_Lizenzen.Items.Add(key)

@@ -11,7 +11,7 @@ Public Class UpdateTests
             Assert.True(update.SendZentraltexte(New Dictionary(Of Long, Strukturen.Daten_zentraltexte)))
             Assert.True(update.SendDokumente(New Dictionary(Of Long, Strukturen.Daten_dokumente)))
             Assert.True(update.SendKunden(kunden))
-            Assert.True(update.SendHinweis(1))
+            Assert.True(update.SendHinweis(2))
             Assert.True(update.SendNewHinweis(New Strukturen.Daten_licens_hinweis With {.text_de = "neu"}))
             Assert.True(update.RegenerateCacheAll(True))
             Assert.Equal("254", update.GetVersion())

@@ -18,7 +18,7 @@ if [ ! -f "$state/server.crt" ]; then
   openssl x509 -req -in "$state/server.csr" -CA "$state/ca.crt" -CAkey "$state/ca.key" -CAcreateserial \
     -days 825 -extfile "$state/ext.cnf" -out "$state/server.crt" 2>/dev/null
 fi
-if [ ! -f /usr/local/share/ca-certificates/gartebex-stand-in.crt ]; then
+if ! cmp -s "$state/ca.crt" /usr/local/share/ca-certificates/gartebex-stand-in.crt; then
   cp "$state/ca.crt" /usr/local/share/ca-certificates/gartebex-stand-in.crt
   update-ca-certificates >/dev/null 2>&1
 fi

@@ -9,7 +9,7 @@ state=/var/lib/gartebex-server
 names="service.example appserver.example server.example sync-api.example dravivex.example"
 mkdir -p "$state"
 if [ ! -f "$state/server.crt" ]; then
-  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=GarteBex stand-in CA" \
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=GarteBex stand-in CA $(date +%s)" \
     -keyout "$state/ca.key" -out "$state/ca.crt" 2>/dev/null
   openssl req -newkey rsa:2048 -nodes -subj "/CN=service.example" \
     -keyout "$state/server.key" -out "$state/server.csr" 2>/dev/null
@@ -23,10 +23,9 @@ if ! cmp -s "$state/ca.crt" /usr/local/share/ca-certificates/gartebex-stand-in.c
   update-ca-certificates >/dev/null 2>&1
 fi
 grep -q "sync-api.example" /etc/hosts || echo "127.0.0.1 $names" >> /etc/hosts
-[ -f "$state/server.pid" ] && kill "$(cat "$state/server.pid")" 2>/dev/null && sleep 0.5
+pkill -f "server/server.py" && sleep 0.5
 nohup python3 "$here/server.py" "$state/server.db" "$state/server.crt" "$state/server.key" 443 "${VERSION:-254}" \
   > "$state/server.log" 2>&1 &
-echo $! > "$state/server.pid"
 for i in $(seq 50); do
   python3 -c "import socket; socket.create_connection(('127.0.0.1', 443), 1)" 2>/dev/null && exit 0
   sleep 0.1

@@ -21,7 +21,7 @@ set +e
 HOME="$home" mono "$vb" | tee "$home/out.txt"; rc=${PIPESTATUS[0]}
 # The deep-link tests need the program started with a link (see tests/GarteBex.Tests/Programm.vb).
 HOME="$home" mono "$vb" ebene ev6://3/ | tee -a "$home/out.txt"; [ "${PIPESTATUS[0]}" = 0 ] || rc=1
-HOME="$home" mono "$XUNIT_CONSOLE" tests/IxmeTo.Tests/bin/Debug/net48/IxmeTo.Tests.dll -parallel none -appdomains denied \
+HOME="$home" mono "$XUNIT_CONSOLE" tests/IxmeTo.Tests/bin/Debug/net48/IxmeTo.Tests.dll -parallel none -noshadow \
   | tee -a "$home/out.txt"; [ "${PIPESTATUS[0]}" = 0 ] || rc=1
 # Each of the three runs must close with its summary.
 [ "$(grep -c ' Total: ' "$home/out.txt")" = 3 ] || rc=1

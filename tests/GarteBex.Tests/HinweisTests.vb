@@ -27,6 +27,7 @@ Public Class HinweisTests
             hf = OffenesHauptfenster(Schluessel, bestaetigen:=False)
             Assert.Single(gezeigt)
             Schliessen(hf)
+            gezeigt.Single().Dispose()
         End Using
     End Sub
 
@@ -43,6 +44,7 @@ Public Class HinweisTests
             Assert.Contains("Verwendung", hinweis.RichTextBox1.Text)
             hinweis.sprache("gb")
             Assert.Contains("proper use", hinweis.RichTextBox1.Text)
+            hinweis.Dispose()
             db.CloseConnection()
         End Using
     End Sub

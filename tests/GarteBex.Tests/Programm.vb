@@ -7,7 +7,7 @@
 Module Programm
     Function Main(args As String()) As Integer
         Dim auswahl = If(args.Length > 0, {"-trait", "Ablauf=Deeplink"}, {"-notrait", "Ablauf=Deeplink"})
-        Dim argumente = {GetType(Programm).Assembly.Location, "-parallel", "none", "-appdomains", "denied"}.Concat(auswahl).ToArray()
+        Dim argumente = {GetType(Programm).Assembly.Location, "-parallel", "none", "-noshadow"}.Concat(auswahl).ToArray()
         Return AppDomain.CurrentDomain.ExecuteAssembly(Environment.GetEnvironmentVariable("XUNIT_CONSOLE"), argumente)
     End Function
 End Module

@@ -21,7 +21,7 @@ Module Beispiel
         Dim beispiel = db.InsertKunde("Beispiel AG", "K-1002", Date.Now)
         db.InsertLicens(CInt(beispiel), "4711002", "false", "false", "Beispiel AG", Nothing, Nothing, Date.Now)
 
-        Dim fenster As New Form With {.Text = "Ebenen und Kunden", .ClientSize = New Size(820, 400)}
+        Dim fenster As New Form With {.Text = "Ebenen und Kunden", .ClientSize = New Size(900, 400)}
         Dim ansicht As New TreeView With {.Dock = DockStyle.Left, .Width = 300}
         Dim kunden As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown}
         fenster.Controls.AddRange({kunden, ansicht})

@@ -23,9 +23,12 @@ if ! cmp -s "$state/ca.crt" /usr/local/share/ca-certificates/gartebex-stand-in.c
   update-ca-certificates >/dev/null 2>&1
 fi
 grep -q "sync-api.example" /etc/hosts || echo "127.0.0.1 $names" >> /etc/hosts
-pkill -f "server/server.py" && sleep 0.5
+# An earlier stand-in is ended by the pid it left, and only while that pid is still the stand-in.
+pid=$(cat "$state/server.pid" 2>/dev/null || true)
+[ -n "$pid" ] && grep -qs server.py "/proc/$pid/cmdline" && kill "$pid" && sleep 0.5
 nohup python3 "$here/server.py" "$state/server.db" "$state/server.crt" "$state/server.key" 443 "${VERSION:-254}" \
   > "$state/server.log" 2>&1 &
+echo $! > "$state/server.pid"
 for i in $(seq 50); do
   python3 -c "import socket; socket.create_connection(('127.0.0.1', 443), 1)" 2>/dev/null && exit 0
   sleep 0.1

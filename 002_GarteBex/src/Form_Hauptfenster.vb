@@ -108,8 +108,9 @@ Partial Public Class Form_Hauptfenster
     Private Sub Form_Hauptfenster_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         ' When a license form exists, closing this window also closes that form and ends the
-        ' application; without one, only this form closes.
-        If IsNothing(FL) = False Then
+        ' application; without one, only this form closes. Application.Exit raises FormClosing
+        ' again (Mono does so without a guard), and that call must not exit once more.
+        If IsNothing(FL) = False AndAlso e.CloseReason <> CloseReason.ApplicationExitCall Then
             FL.Close()
             Application.Exit()
         End If
@@ -365,10 +366,10 @@ Partial Public Class Form_Hauptfenster
 
         'Gehe alle Ebenen durch die wir schon geöffnet hatten
         If zurückspeicher_titel.Count > 0 Then
-            ' Adds one "->" segment per remembered entry; the "=>" segment below always closes the
-            ' text.
+            ' Adds one "->" segment with its level's name per remembered entry (the root has none);
+            ' the "=>" segment below always closes the text.
             For Each _Ebene As Integer In zurückspeicher_titel
-                ebenentext &= "->" & GetLng(Sprache, ebene.ebene.name)
+                ebenentext &= "->" & GetLng(Sprache, database.getEinelzelebene(_Ebene).name)
 #Disable Warning BC42016 ' Umwandlung von "Integer" in "String".
             Next
 
@@ -669,14 +670,26 @@ Partial Public Class Form_Hauptfenster
     End Sub
     Private Sub PictureBox4_Click(sender As Object, e As EventArgs) Handles PictureBox4.Click
 
-        System.Diagnostics.Process.Start("https://www.dravivex.example/impressum")
+        Seite_öffnen("https://www.dravivex.example/impressum")
 
     End Sub
 
     Private Sub PictureBox5_Click(sender As Object, e As EventArgs) Handles PictureBox5.Click
 
-        System.Diagnostics.Process.Start("https://app.dravivex.example/software/documents/")
+        Seite_öffnen("https://app.dravivex.example/software/documents/")
 
+    End Sub
+
+    ''' <summary>
+    ''' Opens a web page. Where the runtime does not hand an address on (Mono), the desktop's
+    ''' opener is started instead.
+    ''' </summary>
+    Private Sub Seite_öffnen(adresse As String)
+        Try
+            System.Diagnostics.Process.Start(adresse)
+        Catch ex As Win32Exception
+            System.Diagnostics.Process.Start("xdg-open", adresse)
+        End Try
     End Sub
 
     Private Sub Timer_cacheupdate_Tick(sender As Object, e As EventArgs) Handles Timer_cacheupdate.Tick
@@ -759,11 +772,13 @@ Partial Public Class Form_Hauptfenster
             Try
                 Dim hinweisForm As New Form_Hinweis
                 ' Cancelling the notice runs exitapp. ShowDialog blocks loading until the notice
-                ' is closed.
+                ' is closed; Mono ignores exitapp's Close while the notice is still up, so a notice
+                ' left unconfirmed closes the window here, and no level is built.
                 AddHandler hinweisForm.UC_hinweis_cancled, AddressOf exitapp
                 hinweisForm.database = database
                 hinweisForm.Api = Api
                 hinweisForm.ShowDialog()
+                If hinweisForm.bestaetigungoffen Then Me.Close() : Exit Sub
 
             Catch ex As Exception
 

@@ -40,4 +40,38 @@ Public Class HauptfensterTests
             hf.Dispose()
         End Using
     End Sub
+
+    ' G15: closing the main window closes the licence form too; Application.Exit's own FormClosing
+    ' does not exit again (under Mono that overflowed the stack).
+    <Fact>
+    Public Sub Schliessen_BeendetHauptfensterUndLizenzformular()
+        Using dialoge As New Dialoge()
+            Dim hf = OffenesHauptfenster()
+            hf.Close()
+            Assert.True(Dialoge.Warten(Function() hf.IsDisposed AndAlso hf.FL.IsDisposed))
+            hf.database.CloseConnection()
+        End Using
+    End Sub
+
+    ' G14: the Impressum and help pictures open their pages, under Mono through the desktop's opener.
+    <Fact>
+    Public Sub Bilder_OeffnenIhreSeitenMitDemOeffnerDesDesktops()
+        Dim ordner = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim protokoll = Path.Combine(ordner, "adressen.txt")
+        File.WriteAllText(Path.Combine(ordner, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & protokoll & """" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x " & Path.Combine(ordner, "xdg-open")).WaitForExit()
+        Dim pfad = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", ordner & ":" & pfad)
+        Using dialoge As New Dialoge()
+            Dim hf = OffenesHauptfenster()
+            Dim adressen = Function() If(File.Exists(protokoll), File.ReadAllLines(protokoll), {})
+            Klicken(hf.PictureBox4)
+            Assert.True(Dialoge.Warten(Function() adressen().Length = 1))
+            Klicken(hf.PictureBox5)
+            Assert.True(Dialoge.Warten(Function() adressen().Length = 2))
+            Assert.Equal({"https://www.dravivex.example/impressum", "https://app.dravivex.example/software/documents/"}, adressen())
+            Schliessen(hf)
+        End Using
+        Environment.SetEnvironmentVariable("PATH", pfad)
+    End Sub
 End Class

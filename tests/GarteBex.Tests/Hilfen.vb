@@ -58,14 +58,19 @@ Friend Module Fenster
             ablage.CloseConnection()
         End If
 
+        Dim hf = Weiter(key).Hauptfenster
+        Assert.True(Dialoge.Warten(Function() hf.Timer_cacheupdate.Enabled, 120))
+        hf.Timer_cacheupdate.Stop()
+        Return hf
+    End Function
+
+    ''' <summary>The licence form with the key chosen, after its Weiter has run.</summary>
+    Function Weiter(key As String) As Form_lizenzpruefung
         Dim fl As New Form_lizenzpruefung()
         fl.ListBox_Lizenzen.Items.Add(key)
         fl.ListBox_Lizenzen.SelectedIndex = 0
         GetType(Form_lizenzpruefung).GetMethod("Weiter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(fl, Nothing)
-        Dim hf = fl.Hauptfenster
-        Assert.True(Dialoge.Warten(Function() hf.Timer_cacheupdate.Enabled, 120))
-        hf.Timer_cacheupdate.Stop()
-        Return hf
+        Return fl
     End Function
 
     Sub Schliessen(hf As Form_Hauptfenster)

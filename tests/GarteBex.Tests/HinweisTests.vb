@@ -31,21 +31,36 @@ Public Class HinweisTests
         End Using
     End Sub
 
-    ' G4: closing the notice without accepting tells the caller.
+    ' G4: closing the notice (shown in the key's language, RTF from base64) without accepting ends
+    ' the program: the main window and the licence form close, and no level is built.
     <Fact>
-    Public Sub Hinweis_OhneBestaetigungGeschlossen_MeldetAbbruch()
+    Public Sub Hinweis_OhneBestaetigungGeschlossen_BeendetDasProgramm()
         Using dialoge As New Dialoge()
-            Dim db = SynchronisierterCache()
-            Dim abgebrochen = False
-            Dim hinweis As New Form_Hinweis With {.database = db, .Api = New API("", Schluessel, db)}
-            AddHandler hinweis.UC_hinweis_cancled, Sub() abgebrochen = True
-            hinweis.ShowDialog()
-            Assert.True(abgebrochen)
-            Assert.Contains("Verwendung", hinweis.RichTextBox1.Text)
-            hinweis.sprache("gb")
-            Assert.Contains("proper use", hinweis.RichTextBox1.Text)
+            Dim ablage As New Class_sqli(Path.GetTempFileName())
+            ablage.setActualKey(Schluessel)
+            AufDemServer(ablage, "DELETE FROM hinweis_ok WHERE license_id = 1")
+            ablage.CloseConnection()
+            If Directory.Exists(Ordner(Schluessel)) Then Directory.Delete(Ordner(Schluessel), True)
+            Dim texte As New List(Of String)
+            Dim hinweis As Form_Hinweis = Nothing
+            dialoge.Eigene = Function(f)
+                                 If hinweis Is Nothing AndAlso TypeOf f Is Form_Hinweis Then
+                                     hinweis = f
+                                     texte.Add(hinweis.RichTextBox1.Text)
+                                     hinweis.sprache("gb")
+                                     texte.Add(hinweis.RichTextBox1.Text)
+                                 End If
+                                 Return False
+                             End Function
+            Dim fl = Weiter(Schluessel)
+            Dim hf = fl.Hauptfenster
+            Dim gebaut = False
+            AddHandler hf.FlowLayoutPanel_ebene.ControlAdded, Sub(s, e) gebaut = gebaut OrElse TypeOf e.Control Is UserControl_button
+            Assert.True(Dialoge.Warten(Function() hf.IsDisposed AndAlso fl.IsDisposed, 120))
+            Assert.False(gebaut)
+            Assert.Contains("Verwendung", texte(0))
+            Assert.Contains("proper use", texte(1))
             hinweis.Dispose()
-            db.CloseConnection()
         End Using
     End Sub
 End Class

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 Public Class LizenzTests
 
     ' G1: without a dongle the licence check refuses to start.
@@ -17,10 +15,7 @@ Public Class LizenzTests
     Public Sub Weiter_OeffnetHauptfensterMitEigenemCache()
         Dim key = "G2" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Using dialoge As New Dialoge()
-            Dim fl As New Form_lizenzpruefung()
-            fl.ListBox_Lizenzen.Items.Add(key)
-            fl.ListBox_Lizenzen.SelectedIndex = 0
-            GetType(Form_lizenzpruefung).GetMethod("Weiter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fl, Nothing)
+            Dim fl = Weiter(key)
 
             Dim hf = fl.Hauptfenster
             Assert.NotNull(hf)

@@ -31,7 +31,8 @@ Public Class NavigationTests
             Assert.Single(Steuerelemente(Of UserControl_select)(hf.FlowLayoutPanel_ebene))
             Assert.Equal({1L, 2L}, Dokumente(hf).OrderBy(Function(x) x))
             Assert.StartsWith("easyVERSION 6.254 (", hf.Text)
-            Assert.EndsWith("=>Pumpe", hf.Text)
+            ' The path names each level passed: the root (no name), Anlage, then the current one.
+            Assert.EndsWith(") ->->->Anlage=>Pumpe", hf.Text)
             Assert.Equal({0, 1}, hf.zurückspeicher)
 
             Klicken(hf.PictureBox_zurück)

@@ -22,7 +22,7 @@ Friend Class Dialoge
     End Sub
 
     Private Sub Schliessen(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+        For Each f As Form In Offen()
             If f.Modal AndAlso Not behandelt.Contains(f) AndAlso Not Eigene(f) Then
                 behandelt.Add(f)
                 Geschlossen.Add(f.Text)
@@ -31,6 +31,16 @@ Friend Class Dialoge
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' The open forms, taken under the list's own lock: Mono's finalizer thread removes the forms
+    ''' that nothing disposed from that list while this thread reads it.
+    ''' </summary>
+    Public Shared Function Offen() As List(Of Form)
+        SyncLock Application.OpenForms
+            Return Application.OpenForms.Cast(Of Form)().ToList()
+        End SyncLock
+    End Function
 
     ''' <summary>Lets queued window messages and timers run until the condition holds.</summary>
     Public Shared Function Warten(bedingung As Func(Of Boolean), Optional sekunden As Integer = 30) As Boolean

@@ -80,7 +80,7 @@ Public Class NavigationTests
             Dim hf = OffenesHauptfenster()
             hf.EbeneLaden(1)
             Klicken(Steuerelemente(Of UserControl_dokument)(hf.Panel_dokumente).Single())
-            Dim fenster = Application.OpenForms.OfType(Of Form_Dokument)().Single()
+            Dim fenster = Dialoge.Offen().OfType(Of Form_Dokument)().Single()
             Assert.Equal("Handbuch", fenster.Text)
             Dim stream = CType(fenster.DocumentViewer1.Document, MemoryStream)
             Assert.Same(fenster.Dokumenteninhalt, stream)
@@ -122,7 +122,7 @@ Public Class NavigationTests
             File.Delete(Path.Combine(Ordner(Zweitschluessel), "icon_1_pumpe.png"))
             Klicken(hf.PictureBox_Aktuallisieren)
             Assert.True(Dialoge.Warten(Function() dateien.All(Function(d) File.Exists(Path.Combine(Ordner(Zweitschluessel), d))) AndAlso
-                                            Not Application.OpenForms.OfType(Of Form_bittewarten)().Any()))
+                                            Not Dialoge.Offen().OfType(Of Form_bittewarten)().Any()))
             Schliessen(hf)
         End Using
     End Sub

@@ -206,12 +206,11 @@ namespace IxmeTo
             try
             {
                 // Invalid Base64 or bytes that are not an image throw here. Both are caught, and
-                // the caller gets null.
+                // the caller gets null. GDI+ needs the stream for the whole life of the bitmap,
+                // so it is left open.
                 byte[] bytes = Convert.FromBase64String(base64String);
-                using (MemoryStream ms = new MemoryStream(bytes))
-                {
-                    return new Bitmap(ms);
-                }
+                MemoryStream ms = new MemoryStream(bytes);
+                return new Bitmap(ms);
             }
             catch (Exception ex)
             {

@@ -85,6 +85,7 @@ public class UserControl_LanguageSelector : UserControl
 			Bitmap bitmap = LanguageManager.Base64ToImage(base64Flag);
 			if (bitmap != null)
 			{
+				_currentFlagPictureBox.Image?.Dispose();
 				_currentFlagPictureBox.Image = bitmap;
 			}
 		}
@@ -103,7 +104,7 @@ public class UserControl_LanguageSelector : UserControl
 		{
 			e.DrawBackground();
 			var language = (LanguageData)_comboBox.Items[e.Index];
-			Bitmap flag = LanguageManager.Base64ToImage(language.FlagBase64);
+			using Bitmap flag = LanguageManager.Base64ToImage(language.FlagBase64);
 
 			if (flag != null)
 			{
@@ -156,6 +157,10 @@ public class UserControl_LanguageSelector : UserControl
 	{
 		try
 		{
+			if (disposing)
+			{
+				LanguageManager.Instance.LanguageChanged -= OnLanguageChanged;
+			}
 			if (disposing && components != null)
 			{
 				components.Dispose();

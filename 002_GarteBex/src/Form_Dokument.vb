@@ -23,7 +23,8 @@ Public Class Form_Dokument
             DocumentPrinter1.AutoRotate = True
             DocumentPrinter1.Print(Dokumenteninhalt, "")
         Catch ex As Exception
-
+            ' A failed print is reported, so nobody takes the document for printed.
+            MsgBox(String.Format(IxmeTo.LanguageManager.Instance.GetText("Form_Dokument.Message.PrintError", "Fehler beim Drucken:{0}{1}"), vbCrLf, ex.Message), MsgBoxStyle.Critical, IxmeTo.LanguageManager.Instance.GetText("Common.Error", "Fehler"))
         End Try
     End Sub
 

@@ -135,10 +135,10 @@ Partial Public Class Form_Hauptfenster
     End Sub
 
     ''' <summary>
-    ''' Main navigation. Going forward pushes the level being left unless the target is 0 or the top
-    ''' entry already equals it. Going back pops the top entry and loads it. Example: 0 -&gt; 5
-    ''' -&gt; 7 leaves [0, 5]; back loads 5 and leaves [0]; a second back loads 0 and clears the
-    ''' titles.
+    ''' Main navigation. Going forward pushes the level being left unless the target is 0, the
+    ''' level itself (a reload) or the top entry already equals it. Going back pops the top entry
+    ''' and loads it. Example: 0 -&gt; 5 -&gt; 7 leaves [0, 5]; back loads 5 and leaves [0]; a
+    ''' second back loads 0 and clears the stack and the titles.
     ''' </summary>
     Public Sub EbeneLaden(_aktuelleEbene As Long, Optional IstZurück As Boolean = False)
 
@@ -154,15 +154,17 @@ Partial Public Class Form_Hauptfenster
                 zurückspeicher_titel.RemoveAt(zurückspeicher_titel.Count - 1)
             End If
 
-            ' Reaching the root empties the title list, so the breadcrumb starts fresh.
+            ' Reaching the root empties the back stack and the title list together, so the
+            ' breadcrumb starts fresh and both stay the same length.
             If _aktuelleEbene = 0 Then
+                zurückspeicher.Clear()
                 zurückspeicher_titel.Clear()
             End If
         End If
 
         If Not IstZurück Then
 
-            If _aktuelleEbene <> 0 Then
+            If _aktuelleEbene <> 0 AndAlso _aktuelleEbene <> aktuelleEbene Then
 
 
                 If zurückspeicher.Count > 0 Then
@@ -223,11 +225,13 @@ Partial Public Class Form_Hauptfenster
             Dim zielebene = _aktuelleEbene
             ' This walks up the parent chain until it reaches 0 or below, and the 0 itself is
             ' added. Example: level 7 with parent 5, and 5 with parent 0, gives [5, 0]. Every
-            ' level on the chain needs at least one ref row, and the chain must end.
+            ' level on the chain needs at least one ref row; a level met a second time (levels
+            ' that are each other's parents) ends the walk.
             Do While zielebene > 0
 
                 zielebene = database.GetEbeneRefs(zielebene).Rows(0)("ref_ebene_id")
 
+                If _übergeordneteEbenen.Contains(zielebene) Then Exit Do
                 _übergeordneteEbenen.Add(zielebene)
 
             Loop

@@ -73,7 +73,7 @@ Public Class API
                     httpWebRequest.ContentType = "application/x-www-form-urlencoded"
                     Dim postData As String = "key=" & Schlüssel &
                     "&art=icon" &
-                    "&dateiname=" & datei.dateiname
+                    "&dateiname=" & HttpUtility.UrlEncode(datei.dateiname)
 
                     Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(postData)
                     httpWebRequest.ContentLength = data.Length
@@ -87,8 +87,10 @@ Public Class API
                     getResponse.GetResponseStream.CopyTo(newStream)
                     requestStream.Close()
 
+                    ' The status is read before Close, which disposes the response.
+                    Dim status As Net.HttpStatusCode = getResponse.StatusCode
                     getResponse.Close()
-                    If getResponse.StatusCode = Net.HttpStatusCode.OK Then
+                    If status = Net.HttpStatusCode.OK Then
                         ergebnis_data = Convert.ToBase64String(newStream.ToArray)
                         Dim textVerschlüsselt As String = Crypt.Verschlüsseln(ergebnis_data)
                         If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Dravivex") = False Then
@@ -192,7 +194,7 @@ Public Class API
                     httpWebRequest.ContentType = "application/x-www-form-urlencoded"
                     Dim postData As String = "key=" & Schlüssel &
                     "&art=dokument" &
-                    "&dateiname=" & datei.dateiname
+                    "&dateiname=" & HttpUtility.UrlEncode(datei.dateiname)
 
                     Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(postData)
                     httpWebRequest.ContentLength = data.Length
@@ -206,8 +208,10 @@ Public Class API
                     getResponse.GetResponseStream.CopyTo(newStream)
                     requestStream.Close()
 
+                    ' The status is read before Close, which disposes the response.
+                    Dim status As Net.HttpStatusCode = getResponse.StatusCode
                     getResponse.Close()
-                    If getResponse.StatusCode = Net.HttpStatusCode.OK Then
+                    If status = Net.HttpStatusCode.OK Then
                         ergebnis_data = Convert.ToBase64String(newStream.ToArray)
                         Dim textVerschlüsselt As String = Crypt.Verschlüsseln(ergebnis_data)
                         If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Dravivex") = False Then
@@ -220,7 +224,8 @@ Public Class API
 
                     End If
                 Catch ex As Exception
-
+                    ' A failed download gives Nothing, as promised above, not an empty stream.
+                    Return Nothing
                 End Try
             Else
                 Dim textInDatei As String = My.Computer.FileSystem.ReadAllText(My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Dravivex\" & GetSchlüssel() &
@@ -238,6 +243,8 @@ Public Class API
                         ' fresh download with the current key.
                         Return GetDokument(datei)
                     End If
+                    ' Kept, but unreadable with this key: no document.
+                    Return Nothing
                 End Try
 
             End If

@@ -15,6 +15,8 @@ Public Class Class_database_sync
     Private totalRecords As Integer = 0
     Private processedRecords As Integer = 0
     Private currentTable As String = ""
+    ' Set when a table could not be synced in full; the sync then does not report success.
+    Private tabelleFehlgeschlagen As Boolean = False
 
     Public Sub New(key As String, db As Class_sqli)
 
@@ -60,6 +62,8 @@ Public Class Class_database_sync
                 End If
             Next
 
+            ' A table left incomplete leaves the first sync undone, so the next one is full again.
+            If tabelleFehlgeschlagen Then Return False
             File.WriteAllText(syncStatusFile, DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"))
 
 
@@ -104,7 +108,7 @@ Public Class Class_database_sync
                 End If
             Next
 
-            Return True
+            Return Not tabelleFehlgeschlagen
 
         Catch ex As Exception
 
@@ -143,6 +147,8 @@ Public Class Class_database_sync
 
                 If jsonData IsNot Nothing Then
                     ProcessTableData(tableName, jsonData, form_warten)
+                Else
+                    Throw New WebException("Keine Daten für " & tableName)
                 End If
 
                 position += currentBatchSize
@@ -161,7 +167,7 @@ Public Class Class_database_sync
             form_warten.Ende()
 
         Catch ex As Exception
-
+            tabelleFehlgeschlagen = True
         Finally
             If {"text", "zuordnung_ebene_ebene", "zuordnung_datei_ebene", "zuordnung_selects_ebene", "berechtigung_kunden"}.Contains(tableName.ToLower()) Then
                 database.DisableBatchMode()
@@ -184,9 +190,10 @@ Public Class Class_database_sync
                 Dim apiResponse As ApiResponse = JsonConvert.DeserializeObject(Of ApiResponse)(response)
                 Return Convert.ToInt32(apiResponse.count_total)
             End If
-            Return 0
+            ' No answer is no count, not an empty table.
+            Throw New WebException("Keine Anzahl für " & tableName)
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -327,42 +334,42 @@ Public Class Class_database_sync
                         Case "text"
                             ' Text-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertTextBatch(dataList)
+                                If Not database.InsertTextBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
 
                         Case "ebene"
                             ' Ebene-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertEbeneBatch(dataList)
+                                If Not database.InsertEbeneBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
 
                         Case "selects"
                             ' Selects-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertSelectsBatch(dataList)
+                                If Not database.InsertSelectsBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
 
                         Case "zuordnung_ebene_ebene"
                             ' Zuordnung_ebene_ebene-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertZuordnungEbeneEbeneBatch(dataList)
+                                If Not database.InsertZuordnungEbeneEbeneBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
 
                         Case "zuordnung_datei_ebene"
                             ' Zuordnung_datei_ebene-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertZuordnungDateiEbeneBatch(dataList)
+                                If Not database.InsertZuordnungDateiEbeneBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
 
                         Case "zuordnung_selects_ebene"
                             ' Zuordnung_selects_ebene-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertZuordnungSelectsEbeneBatch(dataList)
+                                If Not database.InsertZuordnungSelectsEbeneBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
                         Case "berechtigung_kunden"
                             ' Berechtigung_kunden-Tabelle als Batch einfügen
                             If dataList.Count > 0 Then
-                                database.InsertBerechtigungKundenBatch(dataList)
+                                If Not database.InsertBerechtigungKundenBatch(dataList) Then Throw New DataException("Seite nicht gespeichert: " & tableName)
                             End If
 
                         Case Else
@@ -376,7 +383,8 @@ Public Class Class_database_sync
             End If
 
         Catch ex As Exception
-
+            ' A page that could not be read or stored fails its table.
+            Throw
         End Try
     End Sub
 
@@ -753,7 +761,7 @@ Public Class Class_database_sync
                 SynchronizeTable(tableName, True)
             Next
 
-            Return True
+            Return Not tabelleFehlgeschlagen
         Catch ex As Exception
 
             Return False

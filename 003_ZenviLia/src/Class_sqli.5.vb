@@ -342,11 +342,14 @@ Partial Public Class Class_sqli
     End Function
 
     ' Methode zum Abrufen aller übergeordneten Ebenen rekursiv
-    Private Function GetUebergeordneteEbenen(ebeneId As Long) As List(Of Long)
+    Private Function GetUebergeordneteEbenen(ebeneId As Long, Optional besucht As List(Of Long) = Nothing) As List(Of Long)
         Try
             ' The list starts with the level itself, so its own documents are always included
             ' alongside the inherited ones.
             Dim result As New List(Of Long) From {ebeneId}
+            ' The levels already met on this walk are shared with every recursive call.
+            If besucht Is Nothing Then besucht = New List(Of Long)
+            besucht.Add(ebeneId)
 
             ' SQL-Abfrage für direkt übergeordnete Ebenen:
             Dim sql As String = "SELECT ref_ebene_id FROM zuordnung_ebene_ebene WHERE ebene_id = @ebene_id"
@@ -356,13 +359,13 @@ Partial Public Class Class_sqli
 
             For Each row As DataRow In queryResult.Rows
                 Dim parentEbeneId As Long = Convert.ToInt64(row("ref_ebene_id"))
-                ' Ids of 0 or below are not followed. Contains only checks this call's own list,
-                ' because each recursive call starts a new list.
-                If parentEbeneId > 0 AndAlso Not result.Contains(parentEbeneId) Then
+                ' Ids of 0 or below are not followed, nor levels already met on this walk, so
+                ' levels that are each other's parents end the recursion.
+                If parentEbeneId > 0 AndAlso Not result.Contains(parentEbeneId) AndAlso Not besucht.Contains(parentEbeneId) Then
                     result.Add(parentEbeneId)
 
                     ' Rekursiv übergeordnete Ebenen der übergeordneten Ebene abrufen
-                    Dim uebergeordneteEbenen As List(Of Long) = GetUebergeordneteEbenen(parentEbeneId)
+                    Dim uebergeordneteEbenen As List(Of Long) = GetUebergeordneteEbenen(parentEbeneId, besucht)
                     For Each uebergeordneteEbeneId As Long In uebergeordneteEbenen
                         If Not result.Contains(uebergeordneteEbeneId) Then
                             result.Add(uebergeordneteEbeneId)

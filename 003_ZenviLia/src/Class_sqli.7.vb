@@ -62,7 +62,7 @@ Partial Public Class Class_sqli
         ' For ids of zero or less, no level row is read; only the id, central texts, child
         ' links and rights are filled in.
         If ebene_id > 0 Then
-            Dim eb As DataRow = GetEbene(ebene_id).Rows(0)
+            Dim eb As DataRow = GetEbene(ebene_id).Rows.Cast(Of DataRow)().FirstOrDefault()
             If Not IsNothing(eb) Then
                 Dim id As Object = eb("ebene_id")
                 ' The id is taken from the stored row rather than from the argument.
@@ -123,9 +123,10 @@ Partial Public Class Class_sqli
             For Each txt As Object In zentraltxt.Rows
                 Dim zentraltxt_row As Strukturen.Daten_textformat = JsonConvert.DeserializeObject(Of Strukturen.Daten_textformat)(txt("format").ToString)
                 ' German and English rows are paired by position, so both queries must return
-                ' their rows in the same order, and the English table needs at least as many
-                ' rows as the German one.
-                zentraltxt_row.text = New Strukturen.Daten_text With {.lng_de = txt("inhalt").ToString, .lng_gb = zentraltxt_gb.Rows(i)("inhalt").ToString}
+                ' their rows in the same order. A German row without an English one at its
+                ' position gets an empty English text.
+                zentraltxt_row.text = New Strukturen.Daten_text With {.lng_de = txt("inhalt").ToString,
+                    .lng_gb = If(zentraltxt_gb IsNot Nothing AndAlso i < zentraltxt_gb.Rows.Count, zentraltxt_gb.Rows(i)("inhalt").ToString, "")}
                 i = i + 1
                 self_return.ebenentexte.Add(zentraltxt_row)
             Next
@@ -172,7 +173,7 @@ Partial Public Class Class_sqli
         self_return.id = ebene_id
 
         If ebene_id > 0 Then
-            Dim eb As DataRow = GetEbene(ebene_id).Rows(0)
+            Dim eb As DataRow = GetEbene(ebene_id).Rows.Cast(Of DataRow)().FirstOrDefault()
             If Not IsNothing(eb) Then
                 Dim id As Object = eb("ebene_id")
                 self_return.id = Convert.ToInt64(id)

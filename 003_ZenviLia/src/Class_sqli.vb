@@ -33,8 +33,8 @@ Partial Public Class Class_sqli
 #Region "Database Initialization"
 
     ''' <summary>
-    ''' Tables must exist before their indexes. If either step fails, the open connection stays
-    ''' assigned and the constructor throws.
+    ''' Tables must exist before their indexes. If either step fails, the connection is closed
+    ''' and the constructor throws.
     ''' </summary>
     Private Sub InitializeDatabase()
         Try
@@ -43,6 +43,7 @@ Partial Public Class Class_sqli
             CreateTables()
             CreateIndexes()
         Catch ex As Exception
+            If connection IsNot Nothing Then connection.Dispose()
             ' Only the message of the original exception is carried into the new one.
             Throw New Exception(String.Format(LanguageManager.Instance.GetText("Class_sqli.Exception.InitError", "Fehler beim Initialisieren der Datenbank: {0}"), ex.Message))
         End Try

@@ -95,6 +95,7 @@ Public Class Class_sync_deletions
             ' method returns False without saving.
             Dim processed As Integer = 0
             Dim tablesProcessed As Integer = 0
+            Dim tabelleFehlgeschlagen As Boolean = False
 
             ' Schritt 5: Für jede Tabelle alle Löschungen in einer Queue abarbeiten
             For Each kvp In deletionsByTable
@@ -111,25 +112,27 @@ Public Class Class_sync_deletions
                     Application.DoEvents()
                 End If
 
-                ' A failure in one table is only logged and the loop continues with the next
-                ' table. The batch functions already catch their own errors and return 0, so this
-                ' mainly covers anything thrown outside them.
+                ' A failure in one table is logged and the loop continues with the next table. The
+                ' batch functions log their own errors and throw them on, so a failed table keeps
+                ' the highest id from being saved below.
                 Try
                     Dim deleted As Integer = ProcessTableDeletions(tableName, tableDeletions)
                     processed += deleted
 
                 Catch ex As Exception
                     System.Diagnostics.Debug.WriteLine($"Fehler beim Verarbeiten von {tableName}: {ex.Message}")
+                    tabelleFehlgeschlagen = True
                 End Try
             Next
 
             ' Schritt 6: Neue letzte ID speichern
             Dim maxId As Long = deletions.Max(Function(d) d.id)
-            ' The stored id only moves forward. It is the largest id among all fetched entries, no
-            ' matter how many rows each table reported or whether its table is handled at all, so
-            ' those entries are not requested again. For example, stored 120 and fetched ids
+            ' The stored id only moves forward, and only when no table failed; otherwise the same
+            ' entries are fetched again next time. It is the largest id among all fetched entries,
+            ' no matter how many rows each table reported or whether its table is handled at all,
+            ' so those entries are not requested again. For example, stored 120 and fetched ids
             ' 121..140 write 140.
-            If maxId > lastProcessedId Then
+            If maxId > lastProcessedId AndAlso Not tabelleFehlgeschlagen Then
                 If showProgress AndAlso form_bittewarten IsNot Nothing Then
                     form_bittewarten.SetAktuell(deletions.Count, "Speichere Fortschritt...")
                     Application.DoEvents()
@@ -214,8 +217,8 @@ Public Class Class_sync_deletions
         Try
             ' Single-column key: each pk_value is converted to Long before joining. For example,
             ' ids 3, 7, 9 give "IN (3,7,9)". One value that cannot be converted fails the whole
-            ' table, which then returns 0. The other single-key batch functions follow the same
-            ' pattern.
+            ' table, whose error is logged and thrown on. The other single-key batch functions
+            ' follow the same pattern.
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM berechtigung WHERE berechtigung_id IN ({String.Join(",", ids)})"
 
@@ -224,7 +227,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Berechtigungen: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -241,7 +244,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Changelog: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -258,7 +261,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Dateien: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -275,7 +278,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Ebenen: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -292,7 +295,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Hinweisen: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -309,7 +312,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Hinweis-OK: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -326,7 +329,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Icons: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -343,7 +346,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Kunden: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -360,7 +363,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Lizenzen: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -377,7 +380,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Selects: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -394,7 +397,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Selects-Content: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -411,7 +414,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Texten: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -422,7 +425,7 @@ Public Class Class_sync_deletions
         ' Composite key: pk_value is a JSON object holding both columns. For example,
         ' {"berechtigung_id":4,"kunde_id":12} becomes "(berechtigung_id = 4 AND kunde_id = 12)".
         ' All pairs are joined with OR into one statement. A missing key or a non-numeric value
-        ' throws, and the whole table then returns 0.
+        ' throws, and the whole table fails.
         Try
             Dim conditions As New List(Of String)
 
@@ -439,7 +442,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Berechtigung-Kunden: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -465,7 +468,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zentraltexten: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -489,7 +492,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Datei-Ebene: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -513,7 +516,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Datei-Selects-Content: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -537,7 +540,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Ebene-Ebene: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -561,7 +564,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Selects-Ebene: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -585,7 +588,7 @@ Public Class Class_sync_deletions
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Zentraltext: {ex.Message}")
-            Return 0
+            Throw
         End Try
     End Function
 

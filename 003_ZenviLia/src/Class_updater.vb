@@ -48,15 +48,18 @@ Public Class Class_updater
                     response.GetResponseStream().CopyTo(ms)
 
                     postStream.Close()
+                    ' The status is read before Close, which disposes the response.
+                    Dim status As HttpStatusCode = response.StatusCode
                     response.Close()
 
-                    If response.StatusCode = HttpStatusCode.OK Then
+                    If status = HttpStatusCode.OK Then
                         Dim responseBytes() As Byte = ms.ToArray()
                         My.Computer.FileSystem.WriteAllBytes(My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Dravivex\" + version + ApiAdmin.ToString + ".exe", responseBytes, False)
                         Process.Start(My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Dravivex\" + version + ApiAdmin.ToString + ".exe", "/CLOSEAPPLICATIONS /SILENT")
                     End If
                 Catch ex As Exception
-
+                    ' A failed download or write is no update.
+                    Return False
                 End Try
             Else
                 Process.Start(My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Dravivex\" + version + ApiAdmin.ToString + ".exe", "/CLOSEAPPLICATIONS /SILENT")

@@ -59,7 +59,9 @@ Public Class Form_Hinweis
 
     Private Sub Form_Hinweis_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Any close before Button1 is clicked counts as a refusal. The close itself is never
-        ' cancelled; the event only tells the caller.
+        ' cancelled; the event only tells the caller. The language manager lives on, so the
+        ' closed form leaves its LanguageChanged event.
+        RemoveHandler LanguageManager.Instance.LanguageChanged, AddressOf OnLanguageChanged
         If bestaetigungoffen Then
             MsgBox(LanguageManager.Instance.GetText("Form_Hinweis.Message.CloseWithoutConfirmation", "Ohne Bestätigung wird das Programm nun geschlossen" & vbNewLine & "Without confirmation the programme is now closed"))
             RaiseEvent UC_hinweis_cancled(sender, e)

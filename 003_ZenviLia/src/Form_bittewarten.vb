@@ -131,6 +131,11 @@ Public Class Form_bittewarten
         ApplyLanguage()
     End Sub
 
+    Private Sub Form_bittewarten_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        ' The language manager lives on; a closed form must not stay subscribed to it.
+        RemoveHandler IxmeTo.LanguageManager.Instance.LanguageChanged, AddressOf OnLanguageChanged
+    End Sub
+
     Private Sub ApplyLanguage()
         ' Before the handle exists nothing is drawn; Load runs this once the handle exists.
         If Me.IsHandleCreated Then

@@ -29,7 +29,8 @@ Public Class PDF
                     Text.SaveState()
                     Text.BeginText()
                     Text.SetFontAndSize(baseFont, 16.0F)
-                    Text.SetTextMatrix(1800, 250)
+                    ' The stamp starts a third of the page in from the left and up from the bottom.
+                    Text.SetTextMatrix(PDFNeuWidth, PDFNeulHeight)
 
                     Text.ShowText(strText01 + Date.Now.ToString(" dd.MM.yyyy HH:mm:ss"))
                     Text.EndText()

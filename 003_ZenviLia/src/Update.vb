@@ -108,7 +108,7 @@ Public Class Update
             req.UserAgent = "GarteBex " + database.GetSchlüssel()
             req.ContentType = "application/x-www-form-urlencoded"
 
-            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + json
+            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + Web.HttpUtility.UrlEncode(json)
             Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(daten)
 
             req.ContentLength = bytes.Length
@@ -150,7 +150,7 @@ Public Class Update
             req.UserAgent = "GarteBex " + database.GetSchlüssel()
             req.ContentType = "application/x-www-form-urlencoded"
 
-            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + json
+            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + Web.HttpUtility.UrlEncode(json)
             Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(daten)
 
             req.ContentLength = bytes.Length
@@ -271,7 +271,7 @@ Public Class Update
             req.UserAgent = "GarteBex " + database.GetSchlüssel()
             req.ContentType = "application/x-www-form-urlencoded"
 
-            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + json
+            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + Web.HttpUtility.UrlEncode(json)
             Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(daten)
 
             req.ContentLength = bytes.Length
@@ -384,7 +384,7 @@ Public Class Update
             req.UserAgent = "GarteBex " + database.GetSchlüssel()
             req.ContentType = "application/x-www-form-urlencoded"
 
-            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + json
+            Dim daten As String = "key=" + database.GetSchlüssel() + "&json=" + Web.HttpUtility.UrlEncode(json)
             Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(daten)
 
             req.ContentLength = bytes.Length

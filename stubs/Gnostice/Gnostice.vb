@@ -1,7 +1,7 @@
 ' Stand-in for the document viewer and printer that Form_Dokument uses (a renderer that
 ' is not rebuilt here). It holds only the types and members that Form_Dokument and its
 ' designer file name: the viewer is a plain control that keeps the loaded stream, the
-' printer keeps the stream it is asked to print. Its types lie in the root namespace Gnostice.
+' printer reads the stream it is asked to print from its start and keeps it. Its types lie in the root namespace Gnostice.
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -251,6 +251,9 @@ Namespace Printer
         Public ReadOnly Property Document As Stream
 
         Public Sub Print(document As Stream, password As String)
+            ' A missing or unreadable stream fails here, as it fails a printer.
+            document.Position = 0
+            document.CopyTo(Stream.Null)
             _Document = document
         End Sub
     End Class

@@ -23,6 +23,10 @@ Public Class ApiTests
             Dim ausCache = Handbuch()
             ausCache.dateiname = "nur_im_cache.pdf"
             Assert.StartsWith("%PDF", Text(api.GetDokument(ausCache)))
+
+            ' Neither in the cache nor on the server: no document.
+            ausCache.dateiname = "fehlt.pdf"
+            Assert.Null(api.GetDokument(ausCache))
             db.CloseConnection()
         End Using
     End Sub
@@ -69,6 +73,9 @@ Public Class ApiTests
             Assert.Equal("Online API", wrapper.DataSource)
             Assert.Equal(1L, CLng(wrapper.GetEbene(1).ebene.id))
             Assert.Equal("entfernt 42", wrapper.GetEbene(42))
+            ' Levels that are each other's parents: level 3 has its own and level 1's documents.
+            db.ExecuteNonQuery("UPDATE zuordnung_ebene_ebene SET ref_ebene_id = 3 WHERE ebene_id = 1")
+            Assert.Equal(2, wrapper.GetEbene(3).dokumente.Count)
             Assert.Null(wrapper.GetDokumentdetailsById(42))
             Assert.Equal("7.1", wrapper.GetVersion())
             Assert.False(wrapper.GetAdmin())

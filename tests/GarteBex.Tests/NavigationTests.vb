@@ -46,11 +46,38 @@ Public Class NavigationTests
             Klicken(hf.PictureBox_Home)
             Assert.Equal(0, CInt(hf.GetAktuelleEbene()))
 
+            ' Home from a deep level, down once more, then back twice: the root ends the way back.
+            Hinunter(hf, 1)
+            Hinunter(hf, 3)
+            Klicken(hf.PictureBox_Home)
+            Hinunter(hf, 2)
+            Klicken(hf.PictureBox_zurück)
+            Klicken(hf.PictureBox_zurück)
+            Assert.Equal(0, CInt(hf.GetAktuelleEbene()))
+            Assert.False(hf.PictureBox_zurück.Enabled)
+
             hf.Api.SetAdmin()
             hf.EbeneLaden(1)
             Assert.True(hf.Label_Admin.Visible)
             Assert.Contains("->[1]", hf.Text)
             Assert.True(Steuerelemente(Of UserControl_dokument)(hf.Panel_dokumente).Single().Label_id.Visible)
+            Schliessen(hf)
+        End Using
+    End Sub
+
+    ' G5 on uneven cache data: a heading without its English text, levels that are each other's parents.
+    <Fact>
+    Public Sub EbeneLaden_UeberschriftOhneEnglischUndElternImKreis()
+        Using dialoge As New Dialoge()
+            Dim hf = OffenesHauptfenster()
+            hf.database.ExecuteNonQuery("DELETE FROM text WHERE text_id = 22")
+            Hinunter(hf, 1)
+            Dim kopf = Steuerelemente(Of UserControl_Label)(hf.FlowLayoutPanel_ebene).Single().labelinhalt.text
+            Assert.Equal({"Anlagenübersicht", ""}, {kopf.lng_de, kopf.lng_gb})
+
+            hf.database.ExecuteNonQuery("UPDATE zuordnung_ebene_ebene SET ref_ebene_id = 3 WHERE ebene_id = 1")
+            hf.EbeneLaden(3)
+            Assert.Equal({1L, 2L}, Dokumente(hf).OrderBy(Function(x) x))
             Schliessen(hf)
         End Using
     End Sub
@@ -87,12 +114,26 @@ Public Class NavigationTests
             Dim reader As New iTextSharp.text.pdf.PdfReader(stream.ToArray())
             Assert.Equal(2, reader.NumberOfPages)
             For seite = 1 To reader.NumberOfPages
-                Assert.Contains("Beispiel AG " & Date.Now.ToString("dd.MM.yyyy"), Text.Encoding.ASCII.GetString(reader.GetPageContent(seite)))
+                Dim inhalt = Text.Encoding.ASCII.GetString(reader.GetPageContent(seite))
+                Assert.Contains("Beispiel AG " & Date.Now.ToString("dd.MM.yyyy"), inhalt)
+                ' The stamp starts on the page.
+                Dim ort = Text.RegularExpressions.Regex.Match(inhalt, "([\d.]+) ([\d.]+) Tm\s*\(Beispiel AG")
+                Assert.InRange(Double.Parse(ort.Groups(1).Value, Globalization.CultureInfo.InvariantCulture), 0, reader.GetPageSize(seite).Width)
+                Assert.InRange(Double.Parse(ort.Groups(2).Value, Globalization.CultureInfo.InvariantCulture), 0, reader.GetPageSize(seite).Height)
             Next
 
             Klicken(fenster.PictureBox1)
             Assert.Same(stream, fenster.DocumentPrinter1.Document)
             fenster.Dispose()
+
+            ' A document the server no longer has opens empty; printing it fails, and says so.
+            hf.database.ExecuteNonQuery("UPDATE datei SET dateiname = 'fehlt.pdf' WHERE datei_id = 1")
+            Klicken(Steuerelemente(Of UserControl_dokument)(hf.Panel_dokumente).Single())
+            Dim leer = Dialoge.Offen().OfType(Of Form_Dokument)().Single()
+            Assert.Null(leer.Dokumenteninhalt)
+            Klicken(leer.PictureBox1)
+            Assert.Equal("Fehler", dialoge.Geschlossen.Last())
+            leer.Dispose()
             Schliessen(hf)
         End Using
     End Sub

@@ -1,7 +1,8 @@
 ' Stand-in for the document viewer and printer that Form_Dokument uses (a renderer that
 ' is not rebuilt here). It holds only the types and members that Form_Dokument and its
 ' designer file name: the viewer is a plain control that keeps the loaded stream, the
-' printer reads the stream it is asked to print from its start and keeps it. Its types lie in the root namespace Gnostice.
+' printer reads the stream it is asked to print from its start and keeps it. Its types lie
+' in the root namespace Gnostice.
 Imports System.IO
 Imports System.Windows.Forms
 

@@ -4,11 +4,9 @@ using System.ComponentModel;
 using System.Diagnostics;
 using System.Drawing;
 using System.Windows.Forms;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace IxmeTo;
 
-[DesignerGenerated]
 public class UserControl_LanguageSelector : UserControl
 {
 	
@@ -19,7 +17,6 @@ public class UserControl_LanguageSelector : UserControl
 	private PictureBox _currentFlagPictureBox;
 
 	public UserControl_LanguageSelector()
-		: base()
 	{
 		InitializeComponent();
 		InitializeLanguageSelector();
@@ -67,8 +64,7 @@ public class UserControl_LanguageSelector : UserControl
 		{
 			for (int i = 0; i < _comboBox.Items.Count; i++)
 			{
-				if (Operators.CompareString(((LanguageData)_comboBox.Items[i]).LanguageCode,
-						    LanguageManager.Instance.CurrentLanguage.LanguageCode, false) == 0)
+				if (((LanguageData)_comboBox.Items[i]).LanguageCode == LanguageManager.Instance.CurrentLanguage.LanguageCode)
 				{
 					_comboBox.SelectedIndex = i;
 					break;
@@ -108,13 +104,12 @@ public class UserControl_LanguageSelector : UserControl
 
 			if (flag != null)
 			{
-				Rectangle dstRect = new Rectangle(checked(e.Bounds.Left + 5), checked(e.Bounds.Top + 5), 50, 30);
+				Rectangle dstRect = new Rectangle(e.Bounds.Left + 5, e.Bounds.Top + 5, 50, 30);
 				e.Graphics.DrawImage(flag, dstRect);
 			}
 			
 			Rectangle textRect =
-				new Rectangle(checked(e.Bounds.Left + 65), e.Bounds.Top, checked(e.Bounds.Width - 65),
-					e.Bounds.Height);
+				new Rectangle(e.Bounds.Left + 65, e.Bounds.Top, e.Bounds.Width - 65, e.Bounds.Height);
 			Brush textBrush = (e.State & DrawItemState.Selected) == DrawItemState.Selected
 				? SystemBrushes.HighlightText
 				: SystemBrushes.ControlText;
@@ -148,7 +143,7 @@ public class UserControl_LanguageSelector : UserControl
 		
 		if (_currentFlagPictureBox != null)
 		{
-			_currentFlagPictureBox.Size = checked(new Size(this.Width - 10, this.Height - 10));
+			_currentFlagPictureBox.Size = new Size(this.Width - 10, this.Height - 10);
 		}
 	}
 

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
-using Microsoft.VisualBasic.CompilerServices;
 using Newtonsoft.Json;
 
 namespace IxmeTo
@@ -354,8 +353,7 @@ namespace IxmeTo
 namespace IxmeTo
 {
     // Hilfsmethoden zur Vereinfachung der Verwendung des Sprachsystems
-    [StandardModule]
-    public sealed class LanguageHelper
+    public static class LanguageHelper
     {
         // Form mit übersetzten Texten versehen
         public static void ApplyLanguageToForm(Form form, string formKey)

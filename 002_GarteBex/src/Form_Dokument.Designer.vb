@@ -57,11 +57,11 @@ Partial Class Form_Dokument
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form_Dokument))
         Me.DocumentViewer1 = New Gnostice.Controls.WinForms.DocumentViewer()
         Me.Panel1 = New System.Windows.Forms.Panel()
-        Me.PictureBox1 = New System.Windows.Forms.PictureBox()
+        Me.PictureBox_Drucken = New System.Windows.Forms.PictureBox()
         Me.PrintDialog1 = New System.Windows.Forms.PrintDialog()
         Me.DocumentPrinter1 = New Gnostice.Printer.DocumentPrinter()
         Me.Panel1.SuspendLayout()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PictureBox_Drucken, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'DocumentViewer1
@@ -171,22 +171,22 @@ Partial Class Form_Dokument
         '
         'Panel1
         '
-        Me.Panel1.Controls.Add(Me.PictureBox1)
+        Me.Panel1.Controls.Add(Me.PictureBox_Drucken)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Top
         Me.Panel1.Location = New System.Drawing.Point(0, 0)
         Me.Panel1.Name = "Panel1"
         Me.Panel1.Size = New System.Drawing.Size(1211, 73)
         Me.Panel1.TabIndex = 1
         '
-        'PictureBox1
+        'PictureBox_Drucken
         '
-        Me.PictureBox1.Image = My.Resources.Resources.print
-        Me.PictureBox1.Location = New System.Drawing.Point(12, 12)
-        Me.PictureBox1.Name = "PictureBox1"
-        Me.PictureBox1.Size = New System.Drawing.Size(65, 50)
-        Me.PictureBox1.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.PictureBox1.TabIndex = 0
-        Me.PictureBox1.TabStop = False
+        Me.PictureBox_Drucken.Image = My.Resources.Resources.print
+        Me.PictureBox_Drucken.Location = New System.Drawing.Point(12, 12)
+        Me.PictureBox_Drucken.Name = "PictureBox_Drucken"
+        Me.PictureBox_Drucken.Size = New System.Drawing.Size(65, 50)
+        Me.PictureBox_Drucken.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.PictureBox_Drucken.TabIndex = 0
+        Me.PictureBox_Drucken.TabStop = False
         '
         'PrintDialog1
         '
@@ -264,13 +264,13 @@ Partial Class Form_Dokument
         Me.Name = "Form_Dokument"
         Me.Text = "Documents"
         Me.Panel1.ResumeLayout(False)
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PictureBox_Drucken, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub
     Friend WithEvents DocumentViewer1 As Gnostice.Controls.WinForms.DocumentViewer
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBox_Drucken As System.Windows.Forms.PictureBox
     Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
     Friend WithEvents DocumentPrinter1 As Gnostice.Printer.DocumentPrinter
 End Class

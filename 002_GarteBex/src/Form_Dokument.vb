@@ -11,7 +11,7 @@ Public Class Form_Dokument
 
     End Sub
 
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
+    Private Sub PictureBox_Drucken_Click(sender As Object, e As EventArgs) Handles PictureBox_Drucken.Click
         Try
             ' Cancelling prints nothing.
             If PrintDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then

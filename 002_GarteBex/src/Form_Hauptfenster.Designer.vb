@@ -27,11 +27,11 @@ Partial Class Form_Hauptfenster
         Me.Panel_menue = New System.Windows.Forms.Panel()
         Me.Label_tree = New System.Windows.Forms.Label()
         Me.ProgressBar_tree = New System.Windows.Forms.ProgressBar()
-        Me.PictureBox5 = New System.Windows.Forms.PictureBox()
-        Me.PictureBox4 = New System.Windows.Forms.PictureBox()
+        Me.PictureBox_Hilfe = New System.Windows.Forms.PictureBox()
+        Me.PictureBox_Impressum = New System.Windows.Forms.PictureBox()
         Me.PictureBox2 = New System.Windows.Forms.PictureBox()
         Me.PictureBox_zurück = New System.Windows.Forms.PictureBox()
-        Me.PictureBox1 = New System.Windows.Forms.PictureBox()
+        Me.PictureBox_Sprache = New System.Windows.Forms.PictureBox()
         Me.PictureBox_Aktuallisieren = New System.Windows.Forms.PictureBox()
         Me.PictureBox_Home = New System.Windows.Forms.PictureBox()
         Me.Panel_ebene = New System.Windows.Forms.Panel()
@@ -44,11 +44,11 @@ Partial Class Form_Hauptfenster
         Me.BackgroundWorker_cacheupdate = New System.ComponentModel.BackgroundWorker()
         Me.Label_Admin = New System.Windows.Forms.TextBox()
         Me.Panel_menue.SuspendLayout()
-        CType(Me.PictureBox5, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.PictureBox4, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PictureBox_Hilfe, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PictureBox_Impressum, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PictureBox2, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PictureBox_zurück, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PictureBox_Sprache, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PictureBox_Aktuallisieren, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PictureBox_Home, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.Panel_ebene.SuspendLayout()
@@ -68,11 +68,11 @@ Partial Class Form_Hauptfenster
         Me.Panel_menue.Controls.Add(Me.Label_Admin)
         Me.Panel_menue.Controls.Add(Me.Label_tree)
         Me.Panel_menue.Controls.Add(Me.ProgressBar_tree)
-        Me.Panel_menue.Controls.Add(Me.PictureBox5)
-        Me.Panel_menue.Controls.Add(Me.PictureBox4)
+        Me.Panel_menue.Controls.Add(Me.PictureBox_Hilfe)
+        Me.Panel_menue.Controls.Add(Me.PictureBox_Impressum)
         Me.Panel_menue.Controls.Add(Me.PictureBox2)
         Me.Panel_menue.Controls.Add(Me.PictureBox_zurück)
-        Me.Panel_menue.Controls.Add(Me.PictureBox1)
+        Me.Panel_menue.Controls.Add(Me.PictureBox_Sprache)
         Me.Panel_menue.Controls.Add(Me.PictureBox_Aktuallisieren)
         Me.Panel_menue.Controls.Add(Me.PictureBox_Home)
         Me.Panel_menue.Dock = System.Windows.Forms.DockStyle.Top
@@ -99,25 +99,25 @@ Partial Class Form_Hauptfenster
         Me.ProgressBar_tree.TabIndex = 10
         Me.ProgressBar_tree.Visible = False
         '
-        'PictureBox5
+        'PictureBox_Hilfe
         '
-        Me.PictureBox5.Image = Global.GarteBex.My.Resources.Resources.help
-        Me.PictureBox5.Location = New System.Drawing.Point(362, 7)
-        Me.PictureBox5.Name = "PictureBox5"
-        Me.PictureBox5.Size = New System.Drawing.Size(64, 50)
-        Me.PictureBox5.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.PictureBox5.TabIndex = 9
-        Me.PictureBox5.TabStop = False
+        Me.PictureBox_Hilfe.Image = Global.GarteBex.My.Resources.Resources.help
+        Me.PictureBox_Hilfe.Location = New System.Drawing.Point(362, 7)
+        Me.PictureBox_Hilfe.Name = "PictureBox_Hilfe"
+        Me.PictureBox_Hilfe.Size = New System.Drawing.Size(64, 50)
+        Me.PictureBox_Hilfe.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.PictureBox_Hilfe.TabIndex = 9
+        Me.PictureBox_Hilfe.TabStop = False
         '
-        'PictureBox4
+        'PictureBox_Impressum
         '
-        Me.PictureBox4.Image = Global.GarteBex.My.Resources.Resources.GH_info
-        Me.PictureBox4.Location = New System.Drawing.Point(292, 7)
-        Me.PictureBox4.Name = "PictureBox4"
-        Me.PictureBox4.Size = New System.Drawing.Size(64, 50)
-        Me.PictureBox4.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.PictureBox4.TabIndex = 8
-        Me.PictureBox4.TabStop = False
+        Me.PictureBox_Impressum.Image = Global.GarteBex.My.Resources.Resources.GH_info
+        Me.PictureBox_Impressum.Location = New System.Drawing.Point(292, 7)
+        Me.PictureBox_Impressum.Name = "PictureBox_Impressum"
+        Me.PictureBox_Impressum.Size = New System.Drawing.Size(64, 50)
+        Me.PictureBox_Impressum.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.PictureBox_Impressum.TabIndex = 8
+        Me.PictureBox_Impressum.TabStop = False
         '
         'PictureBox2
         '
@@ -140,15 +140,15 @@ Partial Class Form_Hauptfenster
         Me.PictureBox_zurück.TabIndex = 4
         Me.PictureBox_zurück.TabStop = False
         '
-        'PictureBox1
+        'PictureBox_Sprache
         '
-        Me.PictureBox1.Image = Global.GarteBex.My.Resources.Resources.GH_deutsch
-        Me.PictureBox1.Location = New System.Drawing.Point(222, 7)
-        Me.PictureBox1.Name = "PictureBox1"
-        Me.PictureBox1.Size = New System.Drawing.Size(64, 50)
-        Me.PictureBox1.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.PictureBox1.TabIndex = 3
-        Me.PictureBox1.TabStop = False
+        Me.PictureBox_Sprache.Image = Global.GarteBex.My.Resources.Resources.GH_deutsch
+        Me.PictureBox_Sprache.Location = New System.Drawing.Point(222, 7)
+        Me.PictureBox_Sprache.Name = "PictureBox_Sprache"
+        Me.PictureBox_Sprache.Size = New System.Drawing.Size(64, 50)
+        Me.PictureBox_Sprache.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.PictureBox_Sprache.TabIndex = 3
+        Me.PictureBox_Sprache.TabStop = False
         '
         'PictureBox_Aktuallisieren
         '
@@ -279,11 +279,11 @@ Partial Class Form_Hauptfenster
         Me.Text = "Main"
         Me.Panel_menue.ResumeLayout(False)
         Me.Panel_menue.PerformLayout()
-        CType(Me.PictureBox5, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.PictureBox4, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PictureBox_Hilfe, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PictureBox_Impressum, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PictureBox2, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PictureBox_zurück, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PictureBox_Sprache, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PictureBox_Aktuallisieren, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PictureBox_Home, System.ComponentModel.ISupportInitialize).EndInit()
         Me.Panel_ebene.ResumeLayout(False)
@@ -305,14 +305,14 @@ Partial Class Form_Hauptfenster
     Public WithEvents Panel_menue As Panel
     Public WithEvents Panel_ebene As Panel
     Public WithEvents Panel_dokumente As Panel
-    Friend WithEvents PictureBox1 As PictureBox
+    Friend WithEvents PictureBox_Sprache As PictureBox
     Friend WithEvents PictureBox_zurück As PictureBox
     Friend WithEvents PictureBox2 As PictureBox
     Friend WithEvents SplitContainer1 As SplitContainer
     Friend WithEvents SplitContainer2 As SplitContainer
     Friend WithEvents PictureBox3 As PictureBox
-    Friend WithEvents PictureBox4 As PictureBox
-    Friend WithEvents PictureBox5 As PictureBox
+    Friend WithEvents PictureBox_Impressum As PictureBox
+    Friend WithEvents PictureBox_Hilfe As PictureBox
     Friend WithEvents ProgressBar_tree As ProgressBar
     Friend WithEvents Label_tree As Label
     Friend WithEvents Timer_cacheupdate As Timer

@@ -8,7 +8,6 @@ Imports System.Windows.Forms
 Imports IxmeTo
 Imports ZenviLia
 Imports ZenviLia.Strukturen
-Imports GarteBex.Form_Dokument
 Imports Newtonsoft
 
 #End Region
@@ -256,15 +255,15 @@ Partial Public Class Form_Hauptfenster
                 ' If either text row or the format JSON is missing, the name keeps its default
                 ' value and the document is still listed.
                 Try ' Zugriff auf die Tabelle über den Column-Namen
-                    Dim _table1 = database.GetTexte("de", dokument.id, "datei").Rows(0)
-                    Dim _table2 = database.GetTexte("gb", dokument.id, "datei").Rows(0)
+                    Dim _text_de = database.GetTexte("de", dokument.id, "datei").Rows(0)
+                    Dim _text_gb = database.GetTexte("gb", dokument.id, "datei").Rows(0)
 
                     ' Formatting comes only from the German row; the English row supplies nothing
                     ' but its content.
-                    dokument.name = Json.JsonConvert.DeserializeObject(Of Daten_textformat)(_table1("format").ToString)
+                    dokument.name = Json.JsonConvert.DeserializeObject(Of Daten_textformat)(_text_de("format").ToString)
 
-                    dokument.name.text.lng_gb = _table2("inhalt")
-                    dokument.name.text.lng_de = _table1("inhalt")
+                    dokument.name.text.lng_gb = _text_gb("inhalt")
+                    dokument.name.text.lng_de = _text_de("inhalt")
 
                 Catch ex As Exception
                 End Try
@@ -274,9 +273,9 @@ Partial Public Class Form_Hauptfenster
                 dokument.ref = New List(Of Long)
                 ' The result must not be Nothing here, because it is enumerated without a check.
                 ' It collects every level the document is attached to.
-                Dim _table3 As DataTable = database.GetDateiRefs_reverse(dokument.id)
+                Dim _dateirefs As DataTable = database.GetDateiRefs_reverse(dokument.id)
 
-                For Each _ebene As DataRow In _table3.Rows
+                For Each _ebene As DataRow In _dateirefs.Rows
                     dokument.ref.Add(_ebene("ebene_id"))
                 Next
 
@@ -359,7 +358,6 @@ Partial Public Class Form_Hauptfenster
                 ebene.selects.Add(_selectmitdaten)
             Next
         End If
-        Dim neueEbene = ebene.ebene.id
 
 
         ' The panel background is the level's stored ARGB colour.
@@ -435,9 +433,9 @@ Partial Public Class Form_Hauptfenster
 
         Dim count = 0
         If IsNothing(ebene.dokumente) = False Then
-            For Each _table As ZenviLia.Strukturen.Daten_dokumente In ebene.dokumente
+            For Each _dateiinhalt As ZenviLia.Strukturen.Daten_dokumente In ebene.dokumente
 
-                Dim _dokument = New UserControl_dokument With {.Sprache = Sprache, .Api = Api, .Dokumenteninhalt = _table}
+                Dim _dokument = New UserControl_dokument With {.Sprache = Sprache, .Api = Api, .Dokumenteninhalt = _dateiinhalt}
                 ' Documents stack vertically with a 10-pixel gap and top margin: y = count *
                 ' (height + 10) + 10. For a height of 50 that gives 10, 70, 130.
                 _dokument.Location = New Point(10, count * (_dokument.Height() + 10) + 10)
@@ -479,10 +477,10 @@ Partial Public Class Form_Hauptfenster
         'fügt die defaultdokumente an.
 
         If IsNothing(ebene.dokumente) = False Then
-            For Each _table As ZenviLia.Strukturen.Daten_dokumente In ebene.dokumente
+            For Each _dateiinhalt As ZenviLia.Strukturen.Daten_dokumente In ebene.dokumente
 
                 Dim _dokument = New UserControl_dokument With {
-                    .Sprache = Sprache, .Api = Api, .Dokumenteninhalt = _table, .quelltyp = MyControl.Buttoninhalt.oneselect.internebezeichnung}
+                    .Sprache = Sprache, .Api = Api, .Dokumenteninhalt = _dateiinhalt, .quelltyp = MyControl.Buttoninhalt.oneselect.internebezeichnung}
                 ' count carries on into the next loop, so selected files are placed below the
                 ' default documents.
                 _dokument.Location = New Point(10, count * (_dokument.Height() + 10) + 10)
@@ -518,11 +516,11 @@ Partial Public Class Form_Hauptfenster
 
                     ' An id with no document row throws, which leads to the message below; the
                     ' remaining files are still added.
-                    Dim _dokument_name = getDatei(_datei)
+                    Dim _dateiinhalt = getDatei(_datei)
 
 
                     Dim neuesDokument = New UserControl_dokument With {
-                    .Sprache = Sprache, .Api = Api, .Dokumenteninhalt = _dokument_name, .quelltyp = MyControl.Buttoninhalt.oneselect.internebezeichnung}
+                    .Sprache = Sprache, .Api = Api, .Dokumenteninhalt = _dateiinhalt, .quelltyp = MyControl.Buttoninhalt.oneselect.internebezeichnung}
                     neuesDokument.Location = New Point(10, count * (neuesDokument.Height() + 10) + 10)
 
                     AddHandler neuesDokument.UC_Click, AddressOf Dokument_click
@@ -561,13 +559,13 @@ Partial Public Class Form_Hauptfenster
         _dateiinhalt.size = _dateirow("size")
 
         Try ' Zugriff auf die Tabelle über den Column-Namen
-            Dim _table1 = database.GetTexte("de", _dateiinhalt.id, "datei").Rows(0)
-            Dim _table2 = database.GetTexte("gb", _dateiinhalt.id, "datei").Rows(0)
+            Dim _text_de = database.GetTexte("de", _dateiinhalt.id, "datei").Rows(0)
+            Dim _text_gb = database.GetTexte("gb", _dateiinhalt.id, "datei").Rows(0)
 
-            _dateiinhalt.name = Json.JsonConvert.DeserializeObject(Of Daten_textformat)(_table1("format").ToString)
+            _dateiinhalt.name = Json.JsonConvert.DeserializeObject(Of Daten_textformat)(_text_de("format").ToString)
 
-            _dateiinhalt.name.text.lng_gb = _table2("inhalt")
-            _dateiinhalt.name.text.lng_de = _table1("inhalt")
+            _dateiinhalt.name.text.lng_gb = _text_gb("inhalt")
+            _dateiinhalt.name.text.lng_de = _text_de("inhalt")
 
         Catch ex As Exception
         End Try
@@ -586,17 +584,17 @@ Partial Public Class Form_Hauptfenster
 
 
         ' Lizensnehmer
-        Dim kundenname = database.GetKundenByLicense(Api.GetSchlüssel()).Rows(0)
+        Dim lizenznehmer = database.GetKundenByLicense(Api.GetSchlüssel()).Rows(0)
 
 
         'Stempel hinzufügen
 
-        Dim vorlage As Stream = Pdf.InfoPDFErstellen(_dokument, kundenname("name"))
+        Dim vorlage As Stream = Pdf.InfoPDFErstellen(_dokument, lizenznehmer("name"))
 
         ' The viewer opens modeless, so several documents can be open at the same time.
-        Dim x = New Form_Dokument With {.Dokumenteninhalt = vorlage, .Text = name}
+        Dim dokumentfenster = New Form_Dokument With {.Dokumenteninhalt = vorlage, .Text = name}
 
-        x.Show()
+        dokumentfenster.Show()
 
 
     End Sub
@@ -650,15 +648,15 @@ Partial Public Class Form_Hauptfenster
 #End Region
 
 
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
+    Private Sub PictureBox_Sprache_Click(sender As Object, e As EventArgs) Handles PictureBox_Sprache.Click
 
         ' Toggles only between "de" and "gb"; any other value leaves the language unchanged. The
         ' current level is then rebuilt in the new language.
         If Sprache = "de" Then
-            PictureBox1.Image = My.Resources.GH_englisch
+            PictureBox_Sprache.Image = My.Resources.GH_englisch
             Sprache = "gb"
         ElseIf Sprache = "gb" Then
-            PictureBox1.Image = My.Resources.GH_deutsch
+            PictureBox_Sprache.Image = My.Resources.GH_deutsch
             Sprache = "de"
         End If
 
@@ -672,13 +670,13 @@ Partial Public Class Form_Hauptfenster
         EbeneLaden(0, True)
 
     End Sub
-    Private Sub PictureBox4_Click(sender As Object, e As EventArgs) Handles PictureBox4.Click
+    Private Sub PictureBox_Impressum_Click(sender As Object, e As EventArgs) Handles PictureBox_Impressum.Click
 
         Seite_öffnen("https://www.dravivex.example/impressum")
 
     End Sub
 
-    Private Sub PictureBox5_Click(sender As Object, e As EventArgs) Handles PictureBox5.Click
+    Private Sub PictureBox_Hilfe_Click(sender As Object, e As EventArgs) Handles PictureBox_Hilfe.Click
 
         Seite_öffnen("https://app.dravivex.example/software/documents/")
 
@@ -718,13 +716,13 @@ Partial Public Class Form_Hauptfenster
 
     End Sub
 
-    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub Form_Hauptfenster_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Giebt die Taste an alle UCs weiter
         RaiseEvent HF_keypressed(sender, e)
     End Sub
 
 
-    Private Sub BackgroundWorker1_DoWork(sender As Object, e As DoWorkEventArgs) Handles BackgroundWorker_cacheupdate.DoWork
+    Private Sub BackgroundWorker_cacheupdate_DoWork(sender As Object, e As DoWorkEventArgs) Handles BackgroundWorker_cacheupdate.DoWork
         ' A server stand newer than the cache's latest change means the cache is out of date.
         updatevorhanden = Api.update.GetCacheTime() > database.getLatestChanges()
 

@@ -122,7 +122,7 @@ Public Class NavigationTests
                 Assert.InRange(Double.Parse(ort.Groups(2).Value, Globalization.CultureInfo.InvariantCulture), 0, reader.GetPageSize(seite).Height)
             Next
 
-            Klicken(fenster.PictureBox1)
+            Klicken(fenster.PictureBox_Drucken)
             Assert.Same(stream, fenster.DocumentPrinter1.Document)
             fenster.Dispose()
 
@@ -131,7 +131,7 @@ Public Class NavigationTests
             Klicken(Steuerelemente(Of UserControl_dokument)(hf.Panel_dokumente).Single())
             Dim leer = Dialoge.Offen().OfType(Of Form_Dokument)().Single()
             Assert.Null(leer.Dokumenteninhalt)
-            Klicken(leer.PictureBox1)
+            Klicken(leer.PictureBox_Drucken)
             Assert.Equal("Fehler", dialoge.Geschlossen.Last())
             leer.Dispose()
             Schliessen(hf)
@@ -145,10 +145,10 @@ Public Class NavigationTests
             Dim hf = OffenesHauptfenster()
             Dim texte = Function() Buttons(hf).Select(Function(b) b.Label1.Text).ToList()
             Assert.Equal({"Anlage A", "Wartung"}, texte())
-            Klicken(hf.PictureBox1)
+            Klicken(hf.PictureBox_Sprache)
             Assert.Equal("gb", hf.Sprache)
             Assert.Equal({"Plant A", "Maintenance"}, texte())
-            Klicken(hf.PictureBox1)
+            Klicken(hf.PictureBox_Sprache)
             Assert.Equal({"Anlage A", "Wartung"}, texte())
             Schliessen(hf)
         End Using

@@ -160,9 +160,9 @@ Public Class API
             Dim response As Net.HttpWebResponse = httpWebRequest.GetResponse()
 
             Dim responseStream = response.GetResponseStream
-            Dim send_reasder As New StreamReader(responseStream)
-            Dim ergebnis As String = send_reasder.ReadToEnd
-            send_reasder.Close()
+            Dim reader As New StreamReader(responseStream)
+            Dim ergebnis As String = reader.ReadToEnd
+            reader.Close()
             responseStream.Close()
             response.Close()
             ' Only a reply containing "responstime" is treated as a translation. Any other text is
@@ -366,10 +366,10 @@ Public Class API
             ' update starts only when the resource value is above 0 and lower. For example, 105
             ' against 106 starts it. Non-numeric text makes Convert.ToInt32 throw here, and
             ' nothing catches it.
-            Dim serverversion As Integer = Convert.ToInt32(GetVersion())
-            Dim software_version As Integer = Convert.ToInt32(result)
-            If serverversion > 0 Then
-                If serverversion < software_version Then
+            Dim programmversion As Integer = Convert.ToInt32(GetVersion())
+            Dim serverversion As Integer = Convert.ToInt32(result)
+            If programmversion > 0 Then
+                If programmversion < serverversion Then
                     ' StartUpdate runs at most once per instance, because the shown code never
                     ' clears updatesperre.
                     If updatesperre = False Then

@@ -23,13 +23,13 @@ Partial Class Form_Hinweis
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.RichTextBox1 = New System.Windows.Forms.RichTextBox()
-        Me.PictureBox1 = New System.Windows.Forms.PictureBox()
+        Me.PictureBox_deutsch = New System.Windows.Forms.PictureBox()
         Me.CheckBox1 = New System.Windows.Forms.CheckBox()
-        Me.Button1 = New System.Windows.Forms.Button()
-        Me.PictureBox2 = New System.Windows.Forms.PictureBox()
+        Me.Button_akzeptieren = New System.Windows.Forms.Button()
+        Me.PictureBox_englisch = New System.Windows.Forms.PictureBox()
         Me.CheckBox2 = New System.Windows.Forms.CheckBox()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.PictureBox2, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PictureBox_deutsch, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.PictureBox_englisch, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'RichTextBox1
@@ -41,15 +41,15 @@ Partial Class Form_Hinweis
         Me.RichTextBox1.TabIndex = 0
         Me.RichTextBox1.Text = ""
         '
-        'PictureBox1
+        'PictureBox_deutsch
         '
-        Me.PictureBox1.Image = My.Resources.Resources.GH_deutsch
-        Me.PictureBox1.Location = New System.Drawing.Point(13, 388)
-        Me.PictureBox1.Name = "PictureBox1"
-        Me.PictureBox1.Size = New System.Drawing.Size(64, 50)
-        Me.PictureBox1.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.PictureBox1.TabIndex = 4
-        Me.PictureBox1.TabStop = False
+        Me.PictureBox_deutsch.Image = My.Resources.Resources.GH_deutsch
+        Me.PictureBox_deutsch.Location = New System.Drawing.Point(13, 388)
+        Me.PictureBox_deutsch.Name = "PictureBox_deutsch"
+        Me.PictureBox_deutsch.Size = New System.Drawing.Size(64, 50)
+        Me.PictureBox_deutsch.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.PictureBox_deutsch.TabIndex = 4
+        Me.PictureBox_deutsch.TabStop = False
         '
         'CheckBox1
         '
@@ -61,25 +61,25 @@ Partial Class Form_Hinweis
         Me.CheckBox1.Text = "zeile"
         Me.CheckBox1.UseVisualStyleBackColor = True
         '
-        'Button1
+        'Button_akzeptieren
         '
-        Me.Button1.Enabled = False
-        Me.Button1.Location = New System.Drawing.Point(706, 386)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(192, 54)
-        Me.Button1.TabIndex = 6
-        Me.Button1.Text = "Ich habe den Hinweis gelesen und Akzeptiere diese"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.Button_akzeptieren.Enabled = False
+        Me.Button_akzeptieren.Location = New System.Drawing.Point(706, 386)
+        Me.Button_akzeptieren.Name = "Button_akzeptieren"
+        Me.Button_akzeptieren.Size = New System.Drawing.Size(192, 54)
+        Me.Button_akzeptieren.TabIndex = 6
+        Me.Button_akzeptieren.Text = "Ich habe den Hinweis gelesen und Akzeptiere diese"
+        Me.Button_akzeptieren.UseVisualStyleBackColor = True
         '
-        'PictureBox2
+        'PictureBox_englisch
         '
-        Me.PictureBox2.Image = My.Resources.Resources.GH_englisch
-        Me.PictureBox2.Location = New System.Drawing.Point(78, 388)
-        Me.PictureBox2.Name = "PictureBox2"
-        Me.PictureBox2.Size = New System.Drawing.Size(64, 50)
-        Me.PictureBox2.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
-        Me.PictureBox2.TabIndex = 7
-        Me.PictureBox2.TabStop = False
+        Me.PictureBox_englisch.Image = My.Resources.Resources.GH_englisch
+        Me.PictureBox_englisch.Location = New System.Drawing.Point(78, 388)
+        Me.PictureBox_englisch.Name = "PictureBox_englisch"
+        Me.PictureBox_englisch.Size = New System.Drawing.Size(64, 50)
+        Me.PictureBox_englisch.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.PictureBox_englisch.TabIndex = 7
+        Me.PictureBox_englisch.TabStop = False
         '
         'CheckBox2
         '
@@ -96,26 +96,26 @@ Partial Class Form_Hinweis
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(910, 450)
         Me.Controls.Add(Me.CheckBox2)
-        Me.Controls.Add(Me.PictureBox2)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.PictureBox_englisch)
+        Me.Controls.Add(Me.Button_akzeptieren)
         Me.Controls.Add(Me.CheckBox1)
-        Me.Controls.Add(Me.PictureBox1)
+        Me.Controls.Add(Me.PictureBox_deutsch)
         Me.Controls.Add(Me.RichTextBox1)
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "Form_Hinweis"
         Me.ShowIcon = False
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.PictureBox2, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PictureBox_deutsch, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.PictureBox_englisch, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
 
     Friend WithEvents RichTextBox1 As RichTextBox
-    Friend WithEvents PictureBox1 As PictureBox
+    Friend WithEvents PictureBox_deutsch As PictureBox
     Friend WithEvents CheckBox1 As CheckBox
-    Friend WithEvents PictureBox2 As PictureBox
+    Friend WithEvents PictureBox_englisch As PictureBox
     Friend WithEvents CheckBox2 As CheckBox
-    Public WithEvents Button1 As Button
+    Public WithEvents Button_akzeptieren As Button
 End Class

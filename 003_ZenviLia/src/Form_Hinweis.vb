@@ -8,9 +8,9 @@ Public Class Form_Hinweis
     Private hinweisdaten As DataTable
     Public bestaetigungoffen = True
     Public Event UC_hinweis_cancled(sender As Object, e As EventArgs)
-    Private Sub CheckBox1_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox2.CheckedChanged, CheckBox1.CheckedChanged
+    Private Sub CheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox2.CheckedChanged, CheckBox1.CheckedChanged
         ' Handles both boxes, so accepting needs both consents ticked.
-        Button1.Enabled = CheckBox1.Checked And CheckBox2.Checked
+        Button_akzeptieren.Enabled = CheckBox1.Checked And CheckBox2.Checked
     End Sub
 
     Private Sub Form_Hinweis_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -34,15 +34,15 @@ Public Class Form_Hinweis
         End If
     End Sub
 
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
+    Private Sub PictureBox_deutsch_Click(sender As Object, e As EventArgs) Handles PictureBox_deutsch.Click
         sprache("de")
     End Sub
 
-    Private Sub PictureBox2_Click(sender As Object, e As EventArgs) Handles PictureBox2.Click
+    Private Sub PictureBox_englisch_Click(sender As Object, e As EventArgs) Handles PictureBox_englisch.Click
         sprache("gb")
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub Button_akzeptieren_Click(sender As Object, e As EventArgs) Handles Button_akzeptieren.Click
         'Bestatigung erhalten
         bestaetigungoffen = False
         ' bestaetigungoffen is already False here, so both branches close without raising
@@ -58,8 +58,8 @@ Public Class Form_Hinweis
     End Sub
 
     Private Sub Form_Hinweis_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ' Any close before Button1 is clicked counts as a refusal. The close itself is never
-        ' cancelled; the event only tells the caller. The language manager lives on, so the
+        ' Any close before Button_akzeptieren is clicked counts as a refusal. The close itself is
+        ' never cancelled; the event only tells the caller. The language manager lives on, so the
         ' closed form leaves its LanguageChanged event.
         RemoveHandler LanguageManager.Instance.LanguageChanged, AddressOf OnLanguageChanged
         If bestaetigungoffen Then
@@ -75,12 +75,12 @@ Public Class Form_Hinweis
             '##########################################################
             'deutsch
             '###########################################################
-            Button1.Text = LanguageManager.Instance.GetText("Form_Hinweis.Button.Accept", "Hinweis gelesen und akzeptiert")
+            Button_akzeptieren.Text = LanguageManager.Instance.GetText("Form_Hinweis.Button.Accept", "Hinweis gelesen und akzeptiert")
             Me.Text = LanguageManager.Instance.GetText("Form_Hinweis.Title", "Hinweise zur Bestimmungsgemäßen Verwendung")
             ' Me.Text must be set first, because its new value is quoted in this text. Likewise
-            ' Button1.Text for CheckBox2 below.
+            ' Button_akzeptieren.Text for CheckBox2 below.
             CheckBox1.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox1.Text", "Ich habe die '{0}' gelesen und bin damit Einverstanden").Replace("{0}", Me.Text)
-            CheckBox2.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox2.Text", "Mit Klick auf '{0}' wird das Formular gespeichert und an die Dravivex AG übermittelt." & vbNewLine & "Ich bin mit der Übermittlung einverstanden.").Replace("{0}", Button1.Text)
+            CheckBox2.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox2.Text", "Mit Klick auf '{0}' wird das Formular gespeichert und an die Dravivex AG übermittelt." & vbNewLine & "Ich bin mit der Übermittlung einverstanden.").Replace("{0}", Button_akzeptieren.Text)
             Try
                 ' Column 2 holds the German text and column 3 the English one. If decoding or
                 ' loading the RTF throws, the raw cell is shown as plain text.
@@ -92,10 +92,10 @@ Public Class Form_Hinweis
             '##########################################################
             'englisch
             '###########################################################
-            Button1.Text = LanguageManager.Instance.GetText("Form_Hinweis.Button.Accept.EN", "Notes read and accepted")
+            Button_akzeptieren.Text = LanguageManager.Instance.GetText("Form_Hinweis.Button.Accept.EN", "Notes read and accepted")
             Me.Text = LanguageManager.Instance.GetText("Form_Hinweis.Title.EN", "Notes On proper use")
             CheckBox1.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox1.Text.EN", "I have read the '{0}' and agree with them.").Replace("{0}", Me.Text)
-            CheckBox2.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox2.Text.EN", "By clicking on '{0}', the form will be saved and transmitted to Dravivex AG." & vbNewLine & "I agree with the transmission.").Replace("{0}", Button1.Text)
+            CheckBox2.Text = LanguageManager.Instance.GetText("Form_Hinweis.CheckBox2.Text.EN", "By clicking on '{0}', the form will be saved and transmitted to Dravivex AG." & vbNewLine & "I agree with the transmission.").Replace("{0}", Button_akzeptieren.Text)
             Try
                 RichTextBox1.Rtf = Class_base64.FromBase64(hinweisdaten.Rows(0)(3))
             Catch ex As Exception

@@ -3,7 +3,7 @@ Imports iTextSharp.text.pdf
 
 Public Class PDF
 
-    Public Function InfoPDFErstellen(pdfdaten As Stream, ByRef strText01 As String) As Stream
+    Public Function InfoPDFErstellen(pdfdaten As Stream, ByRef stempeltext As String) As Stream
         Try
             Using mypdf = pdfdaten
                 Dim ms As New MemoryStream()
@@ -15,12 +15,10 @@ Public Class PDF
                 While zählerReader < pdfReader.NumberOfPages
                     zählerReader += 1
 
-                    pdfstempler.GetOverContent(zählerReader)
-
-                    Dim PDFWidtht As Single = pdfReader.GetPageSize(zählerReader).Width
+                    Dim PDFWidth As Single = pdfReader.GetPageSize(zählerReader).Width
                     Dim PDFHeight As Single = pdfReader.GetPageSize(zählerReader).Height
-                    Dim PDFNeuWidth As Single = PDFWidtht / 3
-                    Dim PDFNeulHeight As Single = PDFHeight / 3
+                    Dim PDFNeuWidth As Single = PDFWidth / 3
+                    Dim PDFNeuHeight As Single = PDFHeight / 3
                     Dim Text As iTextSharp.text.pdf.PdfContentByte
 
                     Text = pdfstempler.GetOverContent(zählerReader)
@@ -30,9 +28,9 @@ Public Class PDF
                     Text.BeginText()
                     Text.SetFontAndSize(baseFont, 16.0F)
                     ' The stamp starts a third of the page in from the left and up from the bottom.
-                    Text.SetTextMatrix(PDFNeuWidth, PDFNeulHeight)
+                    Text.SetTextMatrix(PDFNeuWidth, PDFNeuHeight)
 
-                    Text.ShowText(strText01 + Date.Now.ToString(" dd.MM.yyyy HH:mm:ss"))
+                    Text.ShowText(stempeltext + Date.Now.ToString(" dd.MM.yyyy HH:mm:ss"))
                     Text.EndText()
                     Text.RestoreState()
 
@@ -47,9 +45,5 @@ Public Class PDF
         End Try
 
     End Function
-
-    Public Sub New()
-
-    End Sub
 
 End Class

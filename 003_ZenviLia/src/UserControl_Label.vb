@@ -37,15 +37,15 @@ Public Class UserControl_Label
     ''' <summary>
     ''' Me is raised, not Label1, so listeners always get this control.
     ''' </summary>
-    Private Sub PictureBox1_MouseDown(sender As Object, e As EventArgs) Handles MyBase.MouseDown, Label1.MouseDown
+    Private Sub UserControl_Label_MouseDown(sender As Object, e As EventArgs) Handles MyBase.MouseDown, Label1.MouseDown
         RaiseEvent UC_down(Me, e)
     End Sub
 
-    Private Sub PictureBox1_MouseUp(sender As Object, e As EventArgs) Handles MyBase.MouseUp, Label1.MouseUp
+    Private Sub UserControl_Label_MouseUp(sender As Object, e As EventArgs) Handles MyBase.MouseUp, Label1.MouseUp
         RaiseEvent UC_up(Me, e)
     End Sub
 
-    Private Sub PictureBox1_MouseMove(sender As Object, e As EventArgs) Handles MyBase.MouseMove, Label1.MouseMove
+    Private Sub UserControl_Label_MouseMove(sender As Object, e As EventArgs) Handles MyBase.MouseMove, Label1.MouseMove
         RaiseEvent UC_move(Me, e)
     End Sub
 

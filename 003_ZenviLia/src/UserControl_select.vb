@@ -13,7 +13,7 @@ Public Class UserControl_select
     Public Event UC_Change(sender As Object, e As System.EventArgs, dateien As List(Of Long))
 
 
-    Private Sub UserControl_button_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub UserControl_select_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' Load reads Buttoninhalt and Api, so both must be assigned before the control is first
         ' shown.
@@ -45,7 +45,7 @@ Public Class UserControl_select
     End Sub
 
     Dim clicksperre1 As Date
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles MyBase.Click, Label1.Click
+    Private Sub UserControl_select_Click(sender As Object, e As EventArgs) Handles MyBase.Click, Label1.Click
         If (clicksperre1.AddMilliseconds(300) > Now And clicksperre2.AddMilliseconds(300) > Now) Or Api.GetAdmin() = False Then
 
         Else

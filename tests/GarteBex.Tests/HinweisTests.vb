@@ -12,11 +12,11 @@ Public Class HinweisTests
                                  If gezeigt.Contains(hinweis) Then Return True
                                  gezeigt.Add(hinweis)
                                  hinweis.CheckBox1.Checked = True
-                                 Assert.False(hinweis.Button1.Enabled)
+                                 Assert.False(hinweis.Button_akzeptieren.Enabled)
                                  hinweis.CheckBox2.Checked = True
-                                 Assert.True(hinweis.Button1.Enabled)
+                                 Assert.True(hinweis.Button_akzeptieren.Enabled)
                                  ' After this tick, so that the confirmation's message box gets closed.
-                                 hinweis.BeginInvoke(Sub() Klicken(hinweis.Button1))
+                                 hinweis.BeginInvoke(Sub() Klicken(hinweis.Button_akzeptieren))
                                  Return True
                              End Function
             Dim hf = OffenesHauptfenster(Schluessel, bestaetigen:=False)

@@ -157,11 +157,6 @@ Public Class Class_database_sync
 
                 form_warten.SetAktuell(position, "Syncronisiere: " & tableName.ToUpper)
 
-                If totalRecords > 0 Then
-                    Dim percentage As Double = Math.Round((CDbl(processedRecords) / CDbl(totalRecords)) * 100, 1)
-                    Dim remainingRecords As Integer = totalRecords - processedRecords
-                End If
-
             End While
 
             form_warten.Ende()
@@ -188,7 +183,7 @@ Public Class Class_database_sync
             Dim response As String = MakeHttpRequest(countUrl)
             If response IsNot Nothing Then
                 Dim apiResponse As ApiResponse = JsonConvert.DeserializeObject(Of ApiResponse)(response)
-                Return Convert.ToInt32(apiResponse.count_total)
+                Return apiResponse.count_total
             End If
             ' No answer is no count, not an empty table.
             Throw New WebException("Keine Anzahl für " & tableName)
@@ -267,9 +262,6 @@ Public Class Class_database_sync
 
                 formwarten.SetAktuell(position, "Syncronisiere: " & tableName.ToUpper)
 
-                Dim percentage As Double = Math.Round((CDbl(processedRecords) / CDbl(totalRecords)) * 100, 1)
-                Dim remainingRecords As Integer = totalRecords - processedRecords
-
             End While
 
             formwarten.Ende_tick(Nothing, Nothing)
@@ -291,7 +283,7 @@ Public Class Class_database_sync
 
             If response IsNot Nothing Then
                 Dim apiResponse As ApiResponse = JsonConvert.DeserializeObject(Of ApiResponse)(response)
-                Return Convert.ToInt32(apiResponse.count_total)
+                Return apiResponse.count_total
             End If
             Return 0
         Catch ex As Exception
@@ -304,9 +296,7 @@ Public Class Class_database_sync
 
             Dim dataUrl As String = $"{baseUrl}?key={apiKey}&api=databasesync&tabelle={tableName}&position={position}&limit={BATCH_SIZE}"
 
-            Dim response As String = MakeHttpRequest(dataUrl)
-
-            Return response
+            Return MakeHttpRequest(dataUrl)
         Catch ex As Exception
 
             Return Nothing

@@ -222,8 +222,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM berechtigung WHERE berechtigung_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Berechtigungen: {ex.Message}")
@@ -239,8 +238,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM changelog WHERE changelog_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Changelog: {ex.Message}")
@@ -256,8 +254,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM datei WHERE datei_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Dateien: {ex.Message}")
@@ -273,8 +270,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM ebene WHERE ebene_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Ebenen: {ex.Message}")
@@ -290,8 +286,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM hinweis WHERE hinweis_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Hinweisen: {ex.Message}")
@@ -307,8 +302,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM hinweis_ok WHERE hinweis_ok_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Hinweis-OK: {ex.Message}")
@@ -324,8 +318,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM icon WHERE icon_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Icons: {ex.Message}")
@@ -341,8 +334,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM kunde WHERE kunde_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Kunden: {ex.Message}")
@@ -358,8 +350,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM licens WHERE licens_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Lizenzen: {ex.Message}")
@@ -375,8 +366,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM selects WHERE selects_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Selects: {ex.Message}")
@@ -392,8 +382,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM selects_content WHERE selects_content_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Selects-Content: {ex.Message}")
@@ -409,8 +398,7 @@ Public Class Class_sync_deletions
             Dim ids = deletions.Select(Function(d) Convert.ToInt64(d.pk_value)).ToList()
             Dim sql As String = $"DELETE FROM text WHERE text_id IN ({String.Join(",", ids)})"
 
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Texten: {ex.Message}")
@@ -437,8 +425,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM berechtigung_kunden WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Berechtigung-Kunden: {ex.Message}")
@@ -463,8 +450,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM zentraltext WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zentraltexten: {ex.Message}")
@@ -487,8 +473,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM zuordnung_datei_ebene WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Datei-Ebene: {ex.Message}")
@@ -511,8 +496,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM zuordnung_datei_selects_content WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Datei-Selects-Content: {ex.Message}")
@@ -535,8 +519,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM zuordnung_ebene_ebene WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Ebene-Ebene: {ex.Message}")
@@ -559,8 +542,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM zuordnung_selects_ebene WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Selects-Ebene: {ex.Message}")
@@ -583,8 +565,7 @@ Public Class Class_sync_deletions
             Next
 
             Dim sql As String = $"DELETE FROM zuordnung_zentraltext WHERE {String.Join(" OR ", conditions)}"
-            Dim deleted As Integer = database.ExecuteNonQuery(sql, Nothing)
-            Return deleted
+            Return database.ExecuteNonQuery(sql, Nothing)
 
         Catch ex As Exception
             System.Diagnostics.Debug.WriteLine($"Fehler beim Batch-Löschen von Zuordnung-Zentraltext: {ex.Message}")
@@ -640,9 +621,7 @@ Public Class Class_sync_deletions
                 Dim idText As String = File.ReadAllText(lastProcessedIdFile).Trim()
                 Dim id As Long
                 If Long.TryParse(idText, id) Then
-                    ' idText has already passed TryParse, so this conversion gives the same value
-                    ' and cannot fail.
-                    Return Convert.ToInt64(idText)
+                    Return id
                 End If
             End If
             Return 0

@@ -200,7 +200,7 @@ Partial Public Class Form_Hauptfenster
         aktuelleEbene = _aktuelleEbene
 
         'Einstellungen von Fleche Laden
-        ebene.ebene = database.getEinelzelebene(_aktuelleEbene)
+        ebene.ebene = database.getEinzelebene(_aktuelleEbene)
         ebene.buttons = New List(Of ZenviLia.Strukturen.Daten_eintraege)
 
         'Uberebenen Laden
@@ -208,7 +208,7 @@ Partial Public Class Form_Hauptfenster
         If IsNothing(_refreverse) = False Then
             For Each item In _refreverse.Rows
 
-                ebene.buttons.Add(database.getEinelzelebene(item("ebene_id")))
+                ebene.buttons.Add(database.getEinzelebene(item("ebene_id")))
 
             Next
         End If
@@ -371,7 +371,7 @@ Partial Public Class Form_Hauptfenster
             ' Adds one "->" segment with its level's name per remembered entry (the root has none);
             ' the "=>" segment below always closes the text.
             For Each _Ebene As Integer In zurückspeicher_titel
-                ebenentext &= "->" & GetLng(Sprache, database.getEinelzelebene(_Ebene).name)
+                ebenentext &= "->" & GetLng(Sprache, database.getEinzelebene(_Ebene).name)
 #Disable Warning BC42016 ' Umwandlung von "Integer" in "String".
             Next
 

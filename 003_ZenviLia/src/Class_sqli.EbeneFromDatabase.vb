@@ -5,8 +5,6 @@ Partial Public Class Class_sqli
 
 #Region "Texte - Tabelle für Zentraltext"
 
-#Region "Zentraltext UPDATE Message Language"
-
     ' Text-Eintrag mit spezifischer ZentralText_ID erstellen oder aktualisieren
     Public Function InsertZentraltextWithId(zentraltext_id As Integer, sprache As String, inhalt As String, format As String) As Boolean
         Try
@@ -35,11 +33,7 @@ Partial Public Class Class_sqli
 
 #End Region
 
-#End Region
-
-#Region "TEXTE - Tabelle für Text"
-
-#Region "Text UPDATE Message Language"
+#Region "Ebene aus der Datenbank"
 
     ' Ebene abrufen
     Public Function GetEbeneFromDatabase(ebeneId As Long) As Object
@@ -511,9 +505,6 @@ Partial Public Class Class_sqli
             Return New List(Of Object)
         End Try
     End Function
-
-
-#End Region
 
 
 #End Region

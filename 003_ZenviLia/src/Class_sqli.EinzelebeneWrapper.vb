@@ -55,7 +55,7 @@ Partial Public Class Class_sqli
         End Try
     End Function
 
-    Public Function getEinelzelebene(ebene_id As Long) As Strukturen.Daten_eintraege
+    Public Function getEinzelebene(ebene_id As Long) As Strukturen.Daten_eintraege
         Dim self_return As New Strukturen.Daten_eintraege
         self_return.id = ebene_id
 
@@ -64,16 +64,15 @@ Partial Public Class Class_sqli
         If ebene_id > 0 Then
             Dim eb As DataRow = GetEbene(ebene_id).Rows.Cast(Of DataRow)().FirstOrDefault()
             If Not IsNothing(eb) Then
-                Dim id As Object = eb("ebene_id")
                 ' The id is taken from the stored row rather than from the argument.
-                self_return.id = Convert.ToInt64(id)
+                self_return.id = Convert.ToInt64(eb("ebene_id"))
 
                 Dim txt_lng_de As DataRow = GetTexte("de", self_return.id, "ebene_name").Rows(0)
                 Dim txt_lng_gb As DataRow = GetTexte("gb", self_return.id, "ebene_name").Rows(0)
                 Dim txt_lng_de_text1 As DataRow = GetTexte("de", self_return.id, "ebene_text1").Rows(0)
-                Dim txt_lng_de_text1_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text1").Rows(0)
+                Dim txt_lng_gb_text1 As DataRow = GetTexte("gb", self_return.id, "ebene_text1").Rows(0)
                 Dim txt_lng_de_text2 As DataRow = GetTexte("de", self_return.id, "ebene_text2").Rows(0)
-                Dim txt_lng_de_text2_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text2").Rows(0)
+                Dim txt_lng_gb_text2 As DataRow = GetTexte("gb", self_return.id, "ebene_text2").Rows(0)
 
                 self_return.name = New Strukturen.Daten_text With {.lng_de = txt_lng_de("inhalt"), .lng_gb = txt_lng_gb("inhalt")}
 
@@ -89,10 +88,10 @@ Partial Public Class Class_sqli
                 ' Formatting is read only from the German row's format column; the English row
                 ' contributes its text alone.
                 self_return.format.text1 = JsonConvert.DeserializeObject(Of Strukturen.Daten_textformat)(txt_lng_de_text1("format").ToString)
-                self_return.format.text1.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text1("inhalt").ToString, .lng_gb = txt_lng_de_text1_gb("inhalt").ToString}
+                self_return.format.text1.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text1("inhalt").ToString, .lng_gb = txt_lng_gb_text1("inhalt").ToString}
 
                 self_return.format.text2 = JsonConvert.DeserializeObject(Of Strukturen.Daten_textformat)(txt_lng_de_text2("format").ToString)
-                self_return.format.text2.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text2("inhalt").ToString, .lng_gb = txt_lng_de_text2_gb("inhalt").ToString}
+                self_return.format.text2.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text2("inhalt").ToString, .lng_gb = txt_lng_gb_text2("inhalt").ToString}
 
                 Dim ebene_alpha As Object = eb("ebene_alpha")
                 Dim ebene_r As Object = eb("ebene_r")
@@ -136,8 +135,7 @@ Partial Public Class Class_sqli
         Dim ebene_refs As DataTable = GetEbeneRefs(self_return.id)
         If Not IsNothing(ebene_refs) Then
             For Each ebene As Object In ebene_refs.Rows
-                Dim easd As Long = Convert.ToInt64(ebene("ref_ebene_id"))
-                self_return.ref.Add(easd)
+                self_return.ref.Add(Convert.ToInt64(ebene("ref_ebene_id")))
             Next
         End If
 
@@ -165,25 +163,24 @@ Partial Public Class Class_sqli
     End Function
 
     ''' <summary>
-    ''' Same as getEinelzelebene but without central texts and rights, so ebenentexte and rechte
+    ''' Same as getEinzelebene but without central texts and rights, so ebenentexte and rechte
     ''' keep their initial values.
     ''' </summary>
-    Public Function getEinelzelebene_mini(ebene_id As Long) As Strukturen.Daten_eintraege
+    Public Function getEinzelebene_mini(ebene_id As Long) As Strukturen.Daten_eintraege
         Dim self_return As New Strukturen.Daten_eintraege
         self_return.id = ebene_id
 
         If ebene_id > 0 Then
             Dim eb As DataRow = GetEbene(ebene_id).Rows.Cast(Of DataRow)().FirstOrDefault()
             If Not IsNothing(eb) Then
-                Dim id As Object = eb("ebene_id")
-                self_return.id = Convert.ToInt64(id)
+                self_return.id = Convert.ToInt64(eb("ebene_id"))
 
                 Dim txt_lng_de As DataRow = GetTexte("de", self_return.id, "ebene_name").Rows(0)
                 Dim txt_lng_gb As DataRow = GetTexte("gb", self_return.id, "ebene_name").Rows(0)
                 Dim txt_lng_de_text1 As DataRow = GetTexte("de", self_return.id, "ebene_text1").Rows(0)
-                Dim txt_lng_de_text1_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text1").Rows(0)
+                Dim txt_lng_gb_text1 As DataRow = GetTexte("gb", self_return.id, "ebene_text1").Rows(0)
                 Dim txt_lng_de_text2 As DataRow = GetTexte("de", self_return.id, "ebene_text2").Rows(0)
-                Dim txt_lng_de_text2_gb As DataRow = GetTexte("gb", self_return.id, "ebene_text2").Rows(0)
+                Dim txt_lng_gb_text2 As DataRow = GetTexte("gb", self_return.id, "ebene_text2").Rows(0)
 
                 self_return.name = New Strukturen.Daten_text With {.lng_de = txt_lng_de("inhalt"), .lng_gb = txt_lng_gb("inhalt")}
 
@@ -195,10 +192,10 @@ Partial Public Class Class_sqli
                 self_return.format.b = Convert.ToInt16(eb("b"))
 
                 self_return.format.text1 = JsonConvert.DeserializeObject(Of Strukturen.Daten_textformat)(txt_lng_de_text1("format").ToString)
-                self_return.format.text1.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text1("inhalt").ToString, .lng_gb = txt_lng_de_text1_gb("inhalt").ToString}
+                self_return.format.text1.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text1("inhalt").ToString, .lng_gb = txt_lng_gb_text1("inhalt").ToString}
 
                 self_return.format.text2 = JsonConvert.DeserializeObject(Of Strukturen.Daten_textformat)(txt_lng_de_text2("format").ToString)
-                self_return.format.text2.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text2("inhalt").ToString, .lng_gb = txt_lng_de_text2_gb("inhalt").ToString}
+                self_return.format.text2.text = New Strukturen.Daten_text With {.lng_de = txt_lng_de_text2("inhalt").ToString, .lng_gb = txt_lng_gb_text2("inhalt").ToString}
 
                 Dim ebene_alpha As Object = eb("ebene_alpha")
                 Dim ebene_r As Object = eb("ebene_r")
@@ -222,8 +219,7 @@ Partial Public Class Class_sqli
         Dim ebene_refs As DataTable = GetEbeneRefs(self_return.id)
         If Not IsNothing(ebene_refs) Then
             For Each ebene As Object In ebene_refs.Rows
-                Dim easd As Long = Convert.ToInt64(ebene("ref_ebene_id"))
-                self_return.ref.Add(easd)
+                self_return.ref.Add(Convert.ToInt64(ebene("ref_ebene_id")))
             Next
         End If
 
@@ -238,7 +234,7 @@ Partial Public Class Class_sqli
             ' Any failure, including a missing reverse-link table, ends the loop and returns
             ' the entries collected so far.
             For Each ebene As Object In ebene_refs_reverse.Rows
-                self_return.Add(getEinelzelebene(ebene("ebene_id")))
+                self_return.Add(getEinzelebene(ebene("ebene_id")))
             Next
         Catch ex As Exception
         End Try
@@ -252,7 +248,7 @@ Partial Public Class Class_sqli
             Dim ebene_refs_reverse As DataTable = GetEbeneRefsReverse(ebene_id)
             ' Any failure ends the loop and returns the entries collected so far.
             For Each ebene As Object In ebene_refs_reverse.Rows
-                self_return.Add(getEinelzelebene_mini(ebene("ebene_id")))
+                self_return.Add(getEinzelebene_mini(ebene("ebene_id")))
             Next
         Catch ex As Exception
 

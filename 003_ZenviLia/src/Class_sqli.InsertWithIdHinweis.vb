@@ -288,14 +288,7 @@ Partial Public Class Class_sqli
             ' that notice only becomes active the next day. Rows with a NULL gueltig_ab never
             ' match.
             Dim sql = "SELECT * FROM hinweis WHERE gueltig_ab <= date('now') ORDER BY gueltig_ab DESC LIMIT 1"
-            Dim result = ExecuteQuery(sql, Nothing)
-
-            If result.Rows.Count > 0 Then
-                Dim hinweisRow = result.Rows(0)
-                Return result
-            Else
-                Return result
-            End If
+            Return ExecuteQuery(sql, Nothing)
         Catch ex As Exception
             Return New DataTable()
         End Try

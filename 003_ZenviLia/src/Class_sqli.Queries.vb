@@ -1,11 +1,6 @@
 Imports System.Data.SQLite
-Imports System.Net.Mime.MediaTypeNames
-Imports System.Web.UI.WebControls
 Imports System.ComponentModel
 Imports Newtonsoft.Json.Linq
-Imports iTextSharp.text.pdf
-Imports System.Web.UI
-Imports iTextSharp.text
 
 Partial Public Class Class_sqli
     ''' <summary>

@@ -98,7 +98,7 @@ Partial Public Class Class_sqli
             Dim databaseManager As Class_database_sync = New Class_database_sync(Schlüssel, Me)
 
             ' Langwierige Synchronisation in einem separaten Thread ausführen
-            Dim syncErfolgreich As Boolean = Await Task.Run(Function() databaseManager.SynchronizeDatabase())
+            Await Task.Run(Function() databaseManager.SynchronizeDatabase())
             progress.Ende()
 
         Catch ex As Exception

@@ -7,7 +7,7 @@ Public Class Tree
     Friend refids As New List(Of Long)
     Friend colspassperre As Boolean = False
 
-    ' NEU: Caches für Performance
+    ' Caches für Performance
     Private ebenenCache As Dictionary(Of Long, Strukturen.Daten_eintraege)
     Private buttonCache As Dictionary(Of Long, List(Of Strukturen.Daten_eintraege))
     Private isInitialized As Boolean = False
@@ -26,7 +26,7 @@ Public Class Tree
         buttonCache = New Dictionary(Of Long, List(Of Strukturen.Daten_eintraege))()
     End Sub
 
-    ' NEU: Cache-Initialisierung mit minimalen Daten
+    ' Cache-Initialisierung mit minimalen Daten
     Private Sub InitializeCache(Optional warten As Form_bittewarten = Nothing)
         ' The cache is built only once per instance, and ResetCache makes the next call rebuild
         ' it. If building throws, isInitialized stays False and the next call retries. All writes
@@ -38,7 +38,7 @@ Public Class Tree
 
                 ' ZWEISTUFIGER CACHE-AUFBAU: Erst alle Ebenen, dann Hierarchie
 
-                ' 1. Alle Ebenen laden (PERFORMANCE-OPTIMIERT)
+                ' 1. Alle Ebenen laden
                 If warten IsNot Nothing Then
                     warten.SetAktuell("Lade alle Ebenen aus der Datenbank...")
                     ' The load runs on the UI thread, so DoEvents is what lets the wait form
@@ -61,7 +61,7 @@ Public Class Tree
                 Dim hierarchieQuery = "SELECT ebene_id, ref_ebene_id FROM zuordnung_ebene_ebene ORDER BY ref_ebene_id, ebene_id"
                 Dim hierarchieTable = database.ExecuteQuery(hierarchieQuery, Nothing)
 
-                ' 3. Alle Texte laden (PERFORMANCE-OPTIMIERT)
+                ' 3. Alle Texte laden
                 If warten IsNot Nothing Then
                     warten.SetAktuell("Lade Texte für Ebenen...")
                     Application.DoEvents()
@@ -323,18 +323,17 @@ Public Class Tree
         Return tree
     End Function
 
-    ' NEU: Ebene aus Cache oder Datenbank laden
+    ' Ebene aus Cache oder Datenbank laden
     Private Function GetEbeneFromCache(ebeneId As Long) As Strukturen.Daten_eintraege
         If ebenenCache.ContainsKey(ebeneId) Then
             Return ebenenCache(ebeneId)
         Else
             ' Fallback: Aus Datenbank laden
-            Dim ebene = database.getEinelzelebene_mini(ebeneId)
-            Return ebene
+            Return database.getEinzelebene_mini(ebeneId)
         End If
     End Function
 
-    ' NEU: Button-Ebenen aus Cache laden
+    ' Button-Ebenen aus Cache laden
     Private Function GetButtonsFromCache(ebeneId As Long) As List(Of Strukturen.Daten_eintraege)
         ' Unknown ids and leaves get a new empty list. A cached list is returned itself, not a
         ' copy.
@@ -346,7 +345,7 @@ Public Class Tree
         End If
     End Function
 
-    ' NEU: Kind-Knoten rekursiv laden (direkt aus Cache) - PERFORMANCE-OPTIMIERT
+    ' Kind-Knoten rekursiv laden (direkt aus Cache)
     Private Sub LoadChildNodes(parentNode As TreeNode, currentDepth As Integer, maxDepth As Integer)
         ' At the depth limit only a placeholder is added. A node thus ends up with real children,
         ' exactly one placeholder, or nothing.
@@ -376,9 +375,9 @@ Public Class Tree
         Next
     End Sub
 
-    ' NEU: Safe Conversion-Funktionen - PERFORMANCE-OPTIMIERT für häufige DB-Operationen
+    ' Safe Conversion-Funktionen
     Private Shared Function SafeToInt32(value As Object, defaultValue As Integer) As Integer
-        ' PERFORMANCE-BOOST: Alle expliziten DBNull/Strings abfangen OHNE ToString
+        ' Alle expliziten DBNull/Strings abfangen OHNE ToString
         If value Is Nothing OrElse IsDBNull(value) Then Return defaultValue
         ' Nur wenn wirklich nötig ToString aufrufen
         Dim strValue As String = value.ToString().Trim()
@@ -390,7 +389,7 @@ Public Class Tree
     End Function
 
     Private Shared Function SafeToInt16(value As Object, defaultValue As Short) As Short
-        ' PERFORMANCE-BOOST: Alle expliziten DBNull/Strings abfangen OHNE ToString
+        ' Alle expliziten DBNull/Strings abfangen OHNE ToString
         If value Is Nothing OrElse IsDBNull(value) Then Return defaultValue
         ' Nur wenn wirklich nötig ToString aufrufen
         Dim strValue As String = value.ToString().Trim()
@@ -407,12 +406,12 @@ Public Class Tree
         Return If(strValue.Equals("NULL", StringComparison.OrdinalIgnoreCase), defaultValue, strValue)
     End Function
 
-    ' NEU: Hilfsfunktion für Text-Validierung
+    ' Hilfsfunktion für Text-Validierung
     Private Shared Function IsValidText(value As String) As Boolean
         Return Not String.IsNullOrEmpty(value) AndAlso Not value.Equals("NULL", StringComparison.OrdinalIgnoreCase)
     End Function
 
-    ' NEU: Text für Ebene bauen
+    ' Text für Ebene bauen
     Private Function BuildEbeneText(ebene As Strukturen.Daten_eintraege) As String
         ' The label order is id, text1, text2, name, German only. E.g. id 42, text1 "A", empty
         ' text2 and name "B" give "42 | A | B".
@@ -429,7 +428,7 @@ Public Class Tree
         Return ebene_text
     End Function
 
-    ' NEU: Node-Farbe setzen basierend auf Auswahl
+    ' Node-Farbe setzen basierend auf Auswahl
     Private Sub SetNodeColor(node As TreeNode, ebeneId As Long)
         node.BackColor = Color.Transparent
         ' Only levels in refids at build time are blue; double clicks mark green. Click_tree
@@ -454,7 +453,7 @@ Public Class Tree
         Return list
     End Function
 
-    ' NEU: Cache-Reset (z.B. nach Änderungen in der Datenbank)
+    ' Cache-Reset (z.B. nach Änderungen in der Datenbank)
     Public Sub ResetCache()
         ' Existing tree nodes are not rebuilt. Until the cache is built again, child lists come
         ' back empty, so placeholders expand to nothing.
@@ -463,7 +462,7 @@ Public Class Tree
         isInitialized = False
     End Sub
 
-    ' NEU: Cache-Statistiken für Debugging (optional)
+    ' Cache-Statistiken für Debugging (optional)
     Public Function GetCacheStats() As String
         Return $"Ebenen im Cache: {ebenenCache.Count.ToString()}, Button-Zuordnungen: {buttonCache.Count.ToString()}, Initialisiert: {isInitialized.ToString}"
     End Function
@@ -501,7 +500,7 @@ Public Class Tree
         If event_ja Then RaiseEvent Tree_chanded(Me, e)
     End Sub
 
-    ' OPTIMIERT: Verwendet Cache statt Datenbankabfrage
+    ' Verwendet Cache statt Datenbankabfrage
     Private Sub Loadsubtree_tree(sender As TreeView, e As EventArgs)
         If Not IsNothing(sender.SelectedNode) Then
             ' Prüfen ob placeholder Knoten vorhanden ist

@@ -443,7 +443,7 @@ WHERE
             Return Nothing
         End Try
     End Function
-    Public Function GetSZentraltexteByEbene(ebene_id As Long) As DataTable
+    Public Function GetZentraltexteByEbene(ebene_id As Long) As DataTable
         Try
             Dim query As String = "SELECT zentraltext.* FROM zentraltext INNER JOIN zuordnung_zentraltext ON zentraltext.zentraltext_id = zuordnung_zentraltext.zentraltext_id WHERE zuordnung_zentraltext.ebene_id = @ebene_id"
 
@@ -604,7 +604,7 @@ WHERE
     End Function
     Public Function GetZentraltext(zentraltext_id) As DataTable
         Try
-            Dim query As Object = "SELECT * FROM zentraltext WHERE zentraltext_id = @zentraltext_id"
+            Dim query As String = "SELECT * FROM zentraltext WHERE zentraltext_id = @zentraltext_id"
             Dim dt As DataTable = ExecuteQuery(query, New Dictionary(Of String, Object) From {{"@zentraltext_id", zentraltext_id}})
             If dt.Rows.Count > 0 Then
                 Return dt

@@ -19,6 +19,14 @@ Friend Class Dialoge
         Me.Antwort = antwort
         AddHandler timer.Tick, AddressOf Schliessen
         timer.Start()
+        ' Now and then an earlier test leaves a quit behind on this thread under Mono (not only
+        ' where its code called Application.Exit), and the next modal loop ends at once: a MsgBox
+        ' would answer Cancel unseen. A dialog of this helper's own takes that quit first.
+        Using probe As New Form With {.ShowInTaskbar = False}
+            AddHandler probe.Shown, Sub() probe.BeginInvoke(Sub() probe.DialogResult = DialogResult.OK)
+            probe.ShowDialog()
+        End Using
+        Geschlossen.Clear()
     End Sub
 
     Private Sub Schliessen(sender As Object, e As EventArgs)

@@ -36,6 +36,9 @@ Public Class HauptfensterTests
             Assert.True(Dialoge.Warten(Function() Not hf.BackgroundWorker_cacheupdate.IsBusy AndAlso Not Feld(Of Boolean)(hf, "updatevorhanden")))
             tick()
             Assert.NotEqual(Color.LightSalmon, hf.PictureBox_Aktuallisieren.BackColor)
+            ' The last tick started the check again. Left running past the close below, it would
+            ' reopen the cache file while the next test deletes the key's folder.
+            Assert.True(Dialoge.Warten(Function() Not hf.BackgroundWorker_cacheupdate.IsBusy))
             hf.database.CloseConnection()
             hf.Dispose()
         End Using
